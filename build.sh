@@ -1,0 +1,35 @@
+#!/usr/bin/env bash
+# Installs what is missing, builds every part into out/, and runs every test project under Xvfb.
+set -euo pipefail
+here=$(cd "$(dirname "$0")" && pwd)
+cd "$here"
+
+need=()
+for p in mono-complete xvfb xauth; do
+  dpkg -s "$p" >/dev/null 2>&1 || need+=("$p")
+done
+if [ ${#need[@]} -gt 0 ]; then
+  apt-get update -qq
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
+fi
+
+dotnet build ArchivExplorer.slnx -nologo -v q
+
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# Each test run gets its own HOME and Mono registry, so nothing is written outside it.
+tmp=$(mktemp -d)
+trap 'rm -rf "$tmp"' EXIT
+passed=0; failed=0
+for t in out/*.Tests.dll; do
+  log="$tmp/$(basename "$t").log"
+  ( cd out && HOME="$tmp/home" XDG_CONFIG_HOME="$tmp/home/.config" MONO_REGISTRY_PATH="$tmp/registry" MONO_IOMAP=all \
+      timeout 1200 xvfb-run -a mono "$runner" "$(basename "$t")" -parallel none -noshadow ) 2>&1 | tee "$log" || true
+  summary=$(grep -E 'Total: [0-9]+' "$log" | tail -1 || true)
+  total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$summary")
+  bad=$(sed -E 's/.*Errors: ([0-9]+), Failed: ([0-9]+).*/\1+\2/' <<<"$summary")
+  if [ -z "$summary" ]; then failed=$((failed + 1)); continue; fi
+  failed=$((failed + bad)); passed=$((passed + total - ($bad)))
+done
+echo "tests: $passed passed, $failed failed"
+[ "$failed" -eq 0 ]
