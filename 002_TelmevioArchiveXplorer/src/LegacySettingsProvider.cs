@@ -116,8 +116,8 @@ namespace Telmevio.ArchiveXplorer
     }
 
     /// <summary>
-    /// Each GUID setting read here must parse, or the Guid constructor throws and no profile list
-    /// is completed.
+    /// Each GUID setting read here but the store dialog's must parse, or the Guid constructor throws
+    /// and no profile list is completed.
     /// </summary>
     private ArchiveProfile CreateArchiveProfile(string internalConfigName)
     {
@@ -147,7 +147,8 @@ namespace Telmevio.ArchiveXplorer
         searchDialogGuid = _settings.GetSetting("DIALOGID", internalConfigName);
 
       profile.SearchDialogGuid = new Guid(searchDialogGuid);
-      profile.StoreDialogGuid = new Guid(_settings.GetSetting("DIALOGIDS", internalConfigName));
+      // The admin tool saves no store dialog when the store mask is off: that gives Guid.Empty.
+      profile.StoreDialogGuid = Guid.TryParse(_settings.GetSetting("DIALOGIDS", internalConfigName), out var storeDialogGuid) ? storeDialogGuid : Guid.Empty;
       profile.InfoDialogGuid = new Guid(_settings.GetSetting("DIALOGIDI", internalConfigName));
       profile.IsSelective = _settings.GetSetting("SELECTIV", internalConfigName).ToBoolean();
       profile.WebClientUrl = _settings.GetSetting("WEBCLIENTURL", internalConfigName);
@@ -156,7 +157,7 @@ namespace Telmevio.ArchiveXplorer
       profile.CreateThumbnails = _settings.GetSetting("WIN7THUMBS", internalConfigName).ToBoolean();
       profile.ShowCheckedOut = _settings.GetSetting("SHOWCHECKEDOUT", internalConfigName).ToBoolean();
       profile.ShowEmptyFolders = _settings.GetSetting("SHOWEMPTYFOLDERS", internalConfigName).ToBoolean();
-      profile.FolderAsIndex = _settings.GetSetting("FOLDERASINDEX", internalConfigName).ToBoolean();
+      profile.FolderAsIndex = _settings.GetSetting("FOLDERSASINDEX", internalConfigName).ToBoolean();
       profile.HideStoreUser = _settings.GetSetting("HIDESYSTEM", internalConfigName).ToBoolean();
       profile.AutoCheckOut = _settings.GetSetting("AUTOCHECKOUT", internalConfigName).ToBoolean();
       profile.FileExtensionField = _settings.GetSetting("EXTENSIONFIELD", internalConfigName);

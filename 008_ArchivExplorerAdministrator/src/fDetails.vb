@@ -107,7 +107,8 @@ Public Class fDetails
                 MessageBox.Show("Fehler bei der DocuWare Verbindung: " & ex.Message, "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
             fMain.myConfs.Add(fMain.CurrentConf)
-            Me.Dispose()
+            ' Closed once the dialog runs: a form disposed inside its own Load ends the program under Mono.
+            BeginInvoke(New MethodInvoker(AddressOf Close))
         End Try
     End Sub
     ''' <summary>
@@ -934,6 +935,8 @@ Public Class fDetails
             Dim myDialog = myDialogInfos.Dialog.Item(0).GetDialogFromSelfRelation()
             Dim queryresult = myDialog.Query.PostToDialogExpressionRelationForDocumentsQueryResult(query)
             Dim iTotal As Integer = queryresult.Count.Value
+            ' The first answer holds one page; all hits are asked for, so that every document is updated.
+            If queryresult.Items.Count < iTotal Then query.Count = iTotal : queryresult = myDialog.Query.PostToDialogExpressionRelationForDocumentsQueryResult(query)
 
             Dim msg As String = IIf(isoLang = 1, "You are about to update " & iTotal & " documents. This Operation can take very long depending on the number of documents that will be updated. Do you really want to start the process?", "Sind dabei " & iTotal & " Dokumente zu aktualisieren. Dies kann abhängig von der Anzahl an Dokumenten sehr lange dauern. Wollen Sie den Vorgang jetzt starten?")
             ' Cancel is the default button, so pressing Enter does not start the update.

@@ -30,7 +30,7 @@ Public Class fLogin
 
         Else
 
-            Dispose()
+            Close()
 
         End If
 

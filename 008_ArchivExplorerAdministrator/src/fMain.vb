@@ -300,7 +300,7 @@ Public Class fMain
                     End If
                 End If
                 If File.Exists(CentralConfig) Then
-                    File.Copy(CentralConfig, System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\Archivexplorer.config", True)
+                    File.Copy(CentralConfig, System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\ArchivExplorer.config", True)
                     ConfigChanged = True
                 Else
                     If isoLang = 1 Then
@@ -971,7 +971,7 @@ Public Class fMain
     End Sub
     Private Sub importFile(sFile As String, Optional bImport As Boolean = True)
 
-        Dim sTargetFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\Archivexplorer.config"
+        Dim sTargetFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\ArchivExplorer.config"
         Try
             File.Copy(sFile, sTargetFile, True)
             _Configs.Items.Clear()
@@ -1012,7 +1012,7 @@ Public Class fMain
 
     Private Sub ExportierenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportierenToolStripMenuItem.Click
         SaveToFile()
-        Dim sFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\Archivexplorer.config"
+        Dim sFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\ArchivExplorer.config"
 
         If Not File.Exists(sFile) Then
 
@@ -1088,13 +1088,13 @@ Public Class fMain
         Else
             MessageBox.Show("Die ArchivExplorer Konfiguration wird nun neu gestartet", "GAPI Installation", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
-        Shell("""" & s_Path & "ArchivExplorerAdministrator.exe""", AppWinStyle.NormalFocus)
+        Shell("""" & Application.ExecutablePath & """", AppWinStyle.NormalFocus)
         End
     End Sub
 
     Private Sub ExportierenFürIndexingServiceToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportierenFürIndexingServiceToolStripMenuItem.Click
         SaveToFile()
-        Dim sFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\Archivexplorer.config"
+        Dim sFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ArchivExplorer\ArchivExplorer.config"
 
         If Not File.Exists(sFile) Then
 

@@ -34,7 +34,7 @@ Public Class AdminStartTests
         main._UseWinAuth.Checked = False
         main._User.Text = user
         main._Pass.Text = password
-        Assert.Equal({message}, Answer(Sub() main._ButtonTest.PerformClick()))
+        Assert.Equal({message}, Drive(Sub() main._ButtonTest.PerformClick()))
     End Sub
 
     <Fact>

@@ -19,6 +19,8 @@ Public MustInherit Class AdminTestBase
         Next
         Environment.SetEnvironmentVariable("DW_SERVER_ROOT", ServerRoot)
         If File.Exists(ConfigFile) Then File.Delete(ConfigFile)
+        fMain.myConfs = New fMain.myConfigs
+        fMain.CurrentConf = New fMain.myConfig
         Directory.SetCurrentDirectory(Path.GetTempPath())
     End Sub
 
@@ -29,21 +31,39 @@ Public MustInherit Class AdminTestBase
         Directory.Delete(ServerRoot, True)
     End Sub
 
-    ''' <summary>Runs the action and answers every message box it shows; returns their texts.</summary>
-    Protected Shared Function Answer(action As Action, Optional result As DialogResult = DialogResult.OK) As List(Of String)
+    ''' <summary>
+    ''' Runs the action and answers every message box it shows, in turn with the given answers (then
+    ''' OK); hands every other window it opens once to onForm. Returns the texts of the message boxes.
+    ''' </summary>
+    Protected Shared Function Drive(action As Action, Optional onForm As Action(Of Form) = Nothing, Optional answers As DialogResult() = Nothing) As List(Of String)
         Dim texts As New List(Of String)
+        Dim failure As Exception = Nothing
+        Dim seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Using t As New Timer With {.Interval = 50}
             AddHandler t.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                                       If Not f.Visible OrElse TypeOf f Is fMain OrElse Not seen.Add(f) Then Continue For
+                                       If f.GetType().Name = "MessageBoxForm" Then
                                            texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                                           f.DialogResult = result
+                                           f.DialogResult = If(answers IsNot Nothing AndAlso answers.Length >= texts.Count, answers(texts.Count - 1), DialogResult.OK)
+                                       ElseIf onForm IsNot Nothing Then
+                                           ' Posted, so that the windows the handler opens are answered in turn.
+                                           Dim form = f
+                                           f.BeginInvoke(Sub()
+                                                             Try
+                                                                 onForm(form)
+                                                             Catch ex As Exception
+                                                                 failure = If(failure, ex)
+                                                                 form.Close()
+                                                             End Try
+                                                         End Sub)
                                        End If
                                    Next
                                End Sub
             t.Start()
             action()
         End Using
+        If failure IsNot Nothing Then Throw New Exception("in a window: " & failure.Message, failure)
         Return texts
     End Function
 
@@ -53,5 +73,16 @@ Public MustInherit Class AdminTestBase
         main.Show()
         Application.DoEvents()
         Return main
+    End Function
+
+    ''' <summary>Writes the connection to the demo server into the settings, as the main window saves it.</summary>
+    Protected Shared Function Connected(Optional language As String = "1") As Settings
+        Dim s As New Settings
+        s.SaveSetting("LANGUAGE", language)
+        s.SaveSetting("USER", "admin")
+        s.SaveSetting("PASSWORD", mCrypt.QuickEncrypt("admin"))
+        s.SaveSetting("SERVER", "dwserver")
+        s.SaveSetting("ORGANISATION", "Telmevio")
+        Return s
     End Function
 End Class
