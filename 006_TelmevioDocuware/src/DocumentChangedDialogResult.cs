@@ -18,7 +18,10 @@ namespace Telmevio.Docuware
         /// <summary>
         /// Shows the Version Append dialog.
         /// </summary>
-        VersionAppend
+        VersionAppend,
+
+        // The name the WatchDog uses.
+        DocumentChanged = Version
     }
 
     /// <summary>
@@ -49,6 +52,15 @@ namespace Telmevio.Docuware
         /// <summary>
         /// Append radio button was checked.
         /// </summary>
-        Append
+        Append,
+
+        // The names the Explorer extension and the WatchDog use.
+        dwcdrJustAppend = Append,
+        dwcdrNewVersion = NewVersion,
+        dwcdrDocumentChanged = Overwrite,
+        Discard = None,
+        UpdateDocument = Overwrite,
+        StoreVersion = NewVersion,
+        StoreMultifile = NewDocument
     }
 }

@@ -26,8 +26,18 @@ namespace Telmevio.Docuware
         Abort,
 
         /// <summary>
-        /// AbortAll button was pressed.
+        /// AbortAll button was pressed. The callers stop on Abort, so both are one value.
         /// </summary>
-        AbortAll
+        AbortAll = Abort,
+
+        /// <summary>
+        /// Abort was pressed and only the current item is skipped.
+        /// </summary>
+        AbortCurrent,
+
+        // The names the store callers use.
+        OkIndividual = Commit,
+        OkAll = CommitAll,
+        Skip = AbortCurrent
     }
 }

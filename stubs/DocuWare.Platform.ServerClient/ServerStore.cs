@@ -54,6 +54,29 @@ namespace DocuWare.Platform.ServerClient
             return cabinet;
         }
 
+        internal string ContentFile(string sectionId)
+        {
+            return Path.Combine(Folder, "files", sectionId);
+        }
+
+        /// <summary>Adds the file as a section of the document and keeps its content.</summary>
+        internal void AddSection(XElement document, string file)
+        {
+            int number = document.Elements("section").Count() + 1;
+            string id = (string)document.Attribute("id") + "-" + number;
+            while (File.Exists(ContentFile(id)))
+                id += "x";
+            Directory.CreateDirectory(Path.Combine(Folder, "files"));
+            File.Copy(file, ContentFile(id));
+            string type = Path.GetExtension(file).Equals(".txt", StringComparison.OrdinalIgnoreCase) ? "text/plain" : "application/octet-stream";
+            document.Add(new XElement("section", new XAttribute("id", id), new XAttribute("name", Path.GetFileName(file)), new XAttribute("type", type)));
+        }
+
+        internal void DeleteContent(XElement section)
+        {
+            File.Delete(ContentFile((string)section.Attribute("id")));
+        }
+
         internal XElement Document(XElement root, string cabinetId, int id)
         {
             var document = Cabinet(root, cabinetId).Elements("document").FirstOrDefault(d => (int)d.Attribute("id") == id);

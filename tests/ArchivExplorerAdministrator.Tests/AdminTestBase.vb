@@ -13,9 +13,10 @@ Public MustInherit Class AdminTestBase
 
     Protected Sub New()
         Dim demo = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "demo", "dwserver")
-        Directory.CreateDirectory(Path.Combine(ServerRoot, "dwserver"))
-        For Each f In Directory.GetFiles(demo)
-            File.Copy(f, Path.Combine(ServerRoot, "dwserver", Path.GetFileName(f)))
+        For Each f In Directory.GetFiles(demo, "*", SearchOption.AllDirectories)
+            Dim target = Path.Combine(ServerRoot, "dwserver", f.Substring(demo.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(f, target)
         Next
         Environment.SetEnvironmentVariable("DW_SERVER_ROOT", ServerRoot)
         If File.Exists(ConfigFile) Then File.Delete(ConfigFile)
