@@ -1,0 +1,228 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using DevExpress.XtraEditors;
+using Telmevio.Controls;
+using Telmevio.Controls.Dialogs;
+using Telmevio.Docuware;
+using Telmevio.Docuware.Controls;
+using Telmevio.Docuware.PlatformServices;
+using Telmevio.Docuware.Validation;
+using Xunit;
+
+namespace ArchivExplorer.Tests
+{
+    /// <summary>The dialogs of 005 and 006, each driven through its own public members under Xvfb.</summary>
+    public class DialogTests : TestServer
+    {
+        private const string QuickSearch = "a1b2c3d4-1001-4000-8000-000000000011";
+        private const string ResultList = "i_a1b2c3d4-2000-4000-8000-000000000011";
+        private const string Store = "a1b2c3d4-3000-4000-8000-000000000011";
+        private readonly PlatformServicesProxy _proxy = new PlatformServicesProxy { DocuwareServer = "dwserver", UserName = "admin", Password = "admin" };
+
+        public DialogTests()
+        {
+            _proxy.Login("");
+        }
+
+        private FieldDialog Dialog(string dialogId, bool search, MetadataCollection preset)
+        {
+            return new FieldDialog { DmsProxy = _proxy, FileCabinetId = Invoices.ToString(), DialogId = dialogId, IsSearchDialog = search, PresetFieldContent = preset };
+        }
+
+        private static FieldControl Field(Form dialog, string name)
+        {
+            return dialog.Find<SplitContainerControl>("fieldsContainerControl").Panel2.Controls.OfType<FieldControl>().Single(f => f.FieldName == name);
+        }
+
+        private static MetadataCollection Values(params string[] pairs)
+        {
+            var values = new MetadataCollection();
+            for (int i = 0; i < pairs.Length; i += 2)
+                values.SetValue(pairs[i], pairs[i + 1], true);
+            return values;
+        }
+
+        [Fact]
+        public void SearchDialogOffersSelectListsAndCommitsTheFilledFields()
+        {
+            var dialog = Dialog(QuickSearch, true, Values("COMPANY", "Müller GmbH"));
+            List<string> offered = null;
+            UiDriver.Drive(() => dialog.ShowDialog(), form =>
+            {
+                Assert.Equal("Müller GmbH", Field(form, "COMPANY").LeftValue);
+                form.Press("btnReset");
+                Assert.Equal("", Field(form, "COMPANY").LeftValue);
+                Field(form, "COMPANY").LeftValue = "Weber AG";
+                var number = Field(form, "DOCNO");
+                number.IsSelective = true;
+                var list = number.Controls.OfType<MRUEdit>().Single();
+                list.DroppedDown = true;
+                offered = list.Items.Cast<string>().ToList();
+                list.DroppedDown = false;
+                number.LeftValue = offered[0];
+                form.Press("btnCommit");
+            });
+            Assert.Equal(FieldDialogResult.Commit, dialog.Result);
+            Assert.Equal(9, offered.Count);
+            Assert.Equal(new[] { "COMPANY=Weber AG", "DOCNO=RE-1002" }, dialog.CommitedFieldContent.Select(m => m.FieldName + "=" + m.FieldValue));
+        }
+
+        [Fact]
+        public void IndexOfOneDocumentShowsItsSystemFieldsAndKeepsEmptyFields()
+        {
+            var document = _proxy.GetDocumentFromFileCabinet(Invoices, 4);
+            var dialog = Dialog(ResultList, false, document.MetadataList);
+            dialog.Document = document;
+            dialog.SystemFieldsVisible = true;
+            dialog.IgnoreEmptyEntriesChecked = true;
+            List<string> system = null;
+            UiDriver.Drive(() => dialog.ShowDialog(), form =>
+            {
+                system = form.Find<SplitContainerControl>("systemfieldsContainerControl").Panel2.Controls.OfType<FieldControl>().Select(f => f.LeftValue).ToList();
+                Field(form, "NOTES").LeftValue = "checked";
+                form.Press("btnCommit");
+            });
+            Assert.Contains("4", system);
+            Assert.Contains("2", system);
+            Assert.Contains("admin", system);
+            Assert.Equal("checked", dialog.CommitedFieldContent["NOTES"].FieldValue);
+            Assert.Equal("", dialog.CommitedFieldContent["KEYWORDS"].FieldValue);
+        }
+
+        [Fact]
+        public void IndexOfSeveralDocumentsPresetsOnlyCommonValues()
+        {
+            var common = MetadataCollection.GetIntersectingCollection(new[] { 2, 6 }.Select(id => _proxy.GetDocumentFromFileCabinet(Invoices, id).MetadataList).ToList());
+            var dialog = Dialog(ResultList, false, common);
+            dialog.IgnoredFields = new List<string> { "DOCNO" };
+            UiDriver.Drive(() => dialog.ShowDialog(), form =>
+            {
+                Assert.Throws<InvalidOperationException>(() => Field(form, "DOCNO"));
+                Assert.Equal(("Weber AG", ""), (Field(form, "COMPANY").LeftValue, Field(form, "DOCTYPE").LeftValue));
+                form.Press("btnCommit");
+            });
+            Assert.Equal("Weber AG", dialog.CommitedFieldContent["COMPANY"].FieldValue);
+            Assert.False(dialog.CommitedFieldContent.Contains("DOCTYPE"));
+        }
+
+        [Theory]
+        [InlineData("btnCommitAll", DialogResult.None, FieldDialogResult.OkAll)]
+        [InlineData("btnCancel", DialogResult.Yes, FieldDialogResult.Abort)]
+        [InlineData("btnCancel", DialogResult.No, FieldDialogResult.Skip)]
+        public void StoreDialogForSeveralFilesAnswersAsTheStoreLoopExpects(string button, DialogResult abortAll, FieldDialogResult expected)
+        {
+            var dialog = Dialog(Store, false, Values("COMPANY", "Neu AG"));
+            dialog.CommitAllButtonVisible = true;
+            dialog.AbortAllPromptEnabled = true;
+            var texts = UiDriver.Drive(() => dialog.ShowDialog(), form => form.Press(button), abortAll);
+            Assert.Equal(expected, dialog.Result);
+            Assert.Equal(abortAll == DialogResult.None ? 0 : 1, texts.Count);
+        }
+
+        [Theory]
+        [InlineData("btnCommit", true)]
+        [InlineData("btnCancel", false)]
+        public void StoreFromAWorkerThreadShowsTheStoreDialogAndStores(string button, bool stored)
+        {
+            string file = Path.Combine(Root, "saved.txt");
+            File.WriteAllText(file, "saved");
+            int id = 0;
+            UiDriver.Drive(() => id = System.Threading.Tasks.Task.Run(() => Telmevio.Docuware.Dialogs.DialogsHelper.ShowStoreDialog(
+                file, Invoices, new Guid(Store), Values("COMPANY", "Neu AG"), _proxy, true)).Result, form => form.Press(button));
+            Assert.Equal(stored, id > 0);
+            Assert.Equal(stored ? 1 : 0, _proxy.SearchFileCabinetFast(Invoices, Values("COMPANY", "Neu AG"), SearchMode.ssmExact, null, true, 0, false).Count);
+        }
+
+        [Fact]
+        public void DocumentEditingDialogAppendsAttachedFilesAndRefusesNone()
+        {
+            string[] files = Enumerable.Range(1, 3).Select(i => Path.Combine(Root, $"page{i}.txt")).ToArray();
+            foreach (var file in files)
+                File.WriteAllText(file, file);
+            var dialog = new DocumentEditingDialog { DeletePagesEnabled = false, ReorderPagesEnabled = false };
+            dialog.SetDocumentFiles(files.Take(2), false);
+            UiDriver.Drive(() => dialog.ShowDialog(), form =>
+            {
+                if (form is DocumentEditingDialog)
+                {
+                    form.Press("btnAttachDocument");
+                    form.Press("btnOk");
+                    return;
+                }
+                // The file dialog: the name typed into its name box, then Open.
+                AllControls(form).OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown && c.GetType() == typeof(ComboBox)).Text = files[2];
+                AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "Open").PerformClick();
+            });
+            Assert.Equal(DialogResult.OK, dialog.DialogResult);
+            Assert.Equal(files, dialog.GetDocumentFiles());
+
+            var empty = new DocumentEditingDialog();
+            var texts = UiDriver.Drive(() => empty.ShowDialog(), form => { form.Press("btnOk"); form.Press("btnCancel"); });
+            Assert.Equal(new[] { "A document needs at least one file." }, texts);
+        }
+
+        private static IEnumerable<Control> AllControls(Control parent)
+        {
+            return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(AllControls(c)));
+        }
+
+        [Fact]
+        public void DocumentChangedDialogOffersAVersionNotBelowTheCurrent()
+        {
+            var dialog = new DocumentChangedDialog(new DocumentVersion(1, 0), new DocumentVersion(2, 0), DocumentChangedDialogMode.DocumentChanged) { FileName = "RE-1001.pdf" };
+            string shownCurrent = null;
+            UiDriver.Drive(() => dialog.ShowDialog(), form =>
+            {
+                shownCurrent = form.Find<TextEdit>("txtCurrentMajor").Text + "." + form.Find<TextEdit>("txtCurrentMinor").Text;
+                var major = form.Find<SpinEdit>("spinMajor");
+                Assert.Equal(2, major.Value);
+                major.Value = 0;
+                Assert.Equal(2, major.Value);
+                form.Press("btnIncrementMinor");
+                form.Find<MemoEdit>("txtComment").Text = "small fix";
+                ((Button)form.AcceptButton).PerformClick();
+            });
+            Assert.Equal("1.0", shownCurrent);
+            Assert.Equal(DocumentChangedDialogResult.StoreVersion, dialog.Result);
+            Assert.Equal(("1.1", "small fix"), (dialog.NewVersion.ToString(), dialog.NewVersion.Comment));
+        }
+
+        [Fact]
+        public void InputDialogKeepsOkOffBelowTheMinimumLength()
+        {
+            var dialog = new InputDialog("Name", "New name:", "ab") { MinimumLength = 3 };
+            UiDriver.Drive(() => dialog.ShowDialog(), form =>
+            {
+                Assert.False(form.Find<SimpleButton>("btnOk").Enabled);
+                form.Find<TextEdit>("txtInput").Text = "abc";
+                form.Press("btnOk");
+            });
+            Assert.Equal((DialogResult.OK, "abc"), (dialog.DialogResult, dialog.Value));
+            Assert.IsType<PlaceholderComboBox>(new ToolStripPlaceholderComboBox().Control);
+        }
+
+        [Theory]
+        [InlineData(ConditionOperatorCase.LessOrEqual, 1, 0, true)]
+        [InlineData(ConditionOperatorCase.LessOrEqual, 0, 9, false)]
+        [InlineData(ConditionOperatorCase.Greater, 2, 0, false)]
+        [InlineData(ConditionOperatorCase.Equals, 1, 0, true)]
+        [InlineData(ConditionOperatorCase.NotEquals, 1, 0, false)]
+        public void VersionRuleComparesTheBaseWithTheChosenVersion(ConditionOperatorCase op, int major, int minor, bool valid)
+        {
+            var rule = new DocumentVersionValidationRule { ConditionOperator = (DevExpress.XtraEditors.DXErrorProvider.ConditionOperator)Enum.Parse(typeof(DevExpress.XtraEditors.DXErrorProvider.ConditionOperator), op.ToString()), ComparisonBaseValue = new DocumentVersion(1, 0) };
+            Assert.Equal(valid, rule.Validate(new Control { Tag = new DocumentVersion(major, minor) }, null));
+        }
+
+        public enum ConditionOperatorCase { LessOrEqual, Greater, Equals, NotEquals }
+
+        [Fact]
+        public void KeywordFieldSplitsTokens()
+        {
+            var keywords = new BetterKeywordFieldControl { LeftValue = "eins; zwei,drei" };
+            Assert.Equal("eins;zwei;drei", keywords.LeftValue);
+        }
+    }
+}
