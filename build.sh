@@ -5,7 +5,7 @@ here=$(cd "$(dirname "$0")" && pwd)
 cd "$here"
 
 need=()
-for p in mono-complete xvfb xauth; do
+for p in mono-complete xvfb xauth tesseract-ocr tesseract-ocr-eng tesseract-ocr-deu ghostscript; do
   dpkg -s "$p" >/dev/null 2>&1 || need+=("$p")
 done
 if [ ${#need[@]} -gt 0 ]; then

@@ -114,7 +114,18 @@ namespace Telmevio.Imaging
 
 		public string GetTextFromRegion(Stream dataStream, Rectangle rect)
 		{
-			return "Under contrcution....";
+			// The stream is read as a PDF file, as the file overload reads one.
+			string file = Path.GetTempFileName();
+			try
+			{
+				using (var target = File.Create(file))
+					dataStream.CopyTo(target);
+				return GetTextFromRegion(new TelmevioFile { Path = file }, rect);
+			}
+			finally
+			{
+				File.Delete(file);
+			}
 		}
 
 		/// <summary>
