@@ -5,7 +5,7 @@ here=$(cd "$(dirname "$0")" && pwd)
 cd "$here"
 
 need=()
-for p in mono-complete xvfb xauth tesseract-ocr tesseract-ocr-eng tesseract-ocr-deu ghostscript; do
+for p in mono-complete xvfb xauth tesseract-ocr tesseract-ocr-eng tesseract-ocr-deu ghostscript gcc libx11-dev; do
   dpkg -s "$p" >/dev/null 2>&1 || need+=("$p")
 done
 if [ ${#need[@]} -gt 0 ]; then
@@ -14,6 +14,9 @@ if [ ${#need[@]} -gt 0 ]; then
 fi
 
 dotnet build ArchivExplorer.slnx -nologo -v q
+# The native stand-ins of the Windows DLLs (stubs/Win32), beside the assemblies that call them.
+cc -shared -fPIC -O2 -o out/libuser32.so stubs/Win32/user32.c -lX11
+cc -shared -fPIC -O2 -o out/libmapi32.so stubs/Win32/mapi32.c
 
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"

@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts one of the programs against the demo server, with its own HOME and Mono registry under run/.
-#   bash start.sh admin [file.aec] | restart [folders]
+#   bash start.sh admin [file.aec] | explorer [args] | restart [folders]
 set -e
 here=$(cd "$(dirname "$0")" && pwd)
 run="${RUN_DIR:-$here/run}"
@@ -13,6 +13,7 @@ export XDG_CONFIG_HOME="$HOME/.config"
 prog="$1"; shift || true
 case "$prog" in
   admin) exec $xvfb mono "$here/out/ArchivExplorerAdministrator.exe" "$@" ;;
+  explorer) exec $xvfb mono "$here/out/explorer.exe" "$@" ;;
   restart) exec $xvfb mono "$here/out/ArchivExplorerRestart.exe" "$@" ;;
-  *) echo "usage: bash start.sh admin [file.aec] | restart [folders]" >&2; exit 2 ;;
+  *) echo "usage: bash start.sh admin [file.aec] | explorer [args] | restart [folders]" >&2; exit 2 ;;
 esac

@@ -243,6 +243,8 @@ namespace Telmevio.ArchiveXplorer
         [Localizable(false)]
         private void AddFolderMenuItems(GetMenuitemsEventArgs e)
         {
+            // Folders listed at level 0 belong to no profile here, as the background menu does.
+            if (CurrentProfile == null) return;
             List<Rights> cabinetRights = Dms.GetRights(CurrentProfile.FileCabinetGuid, 0);
             bool isWriteIndexDataEnabled = cabinetRights.Contains(Rights.DWRIGHT_WRITEINDEXDATA);
             bool showCheckedOut = CurrentProfile.ShowCheckedOut;
@@ -463,9 +465,6 @@ namespace Telmevio.ArchiveXplorer
                         CurrentProfile.ShowCheckedOut = !CurrentProfile.ShowCheckedOut;
                         Win32.RefreshWindow();
                         break;
-                    case "actionShowAllResults":
-                        ShowAllSearchResults();
-                        break;
                 }
             }
         }
@@ -479,9 +478,6 @@ namespace Telmevio.ArchiveXplorer
                 ShowMoreDocumentsDialog(childItems[0], hWnd);
                 return;
             }
-
-            if (actionVerb == "actionShowAllResults")
-                ShowAllSearchResults();
 
             if (actionVerb == "actionSendEmail")
             {
@@ -2640,7 +2636,8 @@ namespace Telmevio.ArchiveXplorer
                     // "*" folder only groups documents whose deeper levels are empty too.
                     if (isEmptyItem)
                     {
-                        string nextTreeItem = CurrentProfile.GetTreeItem(i + 1);
+                        // Segment i is level i + 1, so the next field is the 1-based item i + 2.
+                        string nextTreeItem = CurrentProfile.GetTreeItem(i + 2);
                         if (nextTreeItem != null)
                             searchCriteria.SetValue(nextTreeItem, ArchiveXplorerFolder.EMPTY_STRING, true);
                     }

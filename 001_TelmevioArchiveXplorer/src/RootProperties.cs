@@ -11,8 +11,16 @@ namespace Telmevio.ArchiveXplorer
     /// <summary>
     /// Property page listing product name, company and version of this assembly.
     /// </summary>
+    [Guid("6C1F3E2A-8B4D-4E5F-9A7B-2D3C4E5F6A7B")]
+    [TargetExtension(Microsoft.Win32.RegistryHive.ClassesRoot, @"CLSID\{0C83238F-AE09-4467-89C1-5280BDD0A319}")]
+    [ComVisible(true)]
     public class RootProperties : PropertySheetExtension
     {
+        public RootProperties()
+        {
+            InitializeComponent();
+        }
+
         private ColumnHeader propColumn;
         private ListView lvProp;
         private ColumnHeader ValueColumn;

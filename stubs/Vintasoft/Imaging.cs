@@ -143,7 +143,8 @@ namespace Vintasoft.Imaging
                 {
                     image.SelectActiveFrame(FrameDimension.Page, i);
                     var page = new Bitmap(image);
-                    page.SetResolution(image.HorizontalResolution, image.VerticalResolution);
+                    // A file without a resolution is taken as 96 dpi, the screen's.
+                    page.SetResolution(image.HorizontalResolution > 0 ? image.HorizontalResolution : 96, image.VerticalResolution > 0 ? image.VerticalResolution : 96);
                     Add(new VintasoftImage(page));
                 }
             }

@@ -1,0 +1,161 @@
+// Stand-in for Windows Explorer (see Shell.cs). Without arguments it runs as the shell with a window
+// on the extension's root; with Explorer's arguments (/e,/select,<target> or /n,/e,<folder>) it opens
+// a window on that folder. Commands work the extension from the command line:
+//   list <folder> | menu <folder> [items] | verb <verb> <folder> [items] | open <folder> <item>
+//   copy <folder> <item>... --to <dir> | rootmenu [verb] | properties
+// Message boxes the extension shows are printed and answered (--answers yes,no,... then OK).
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using LogicNP.EZNamespaceExtensions;
+using ContextMenuExtension = LogicNP.EZShellExtensions.ContextMenuExtension;
+
+namespace Explorer
+{
+    static class Program
+    {
+        [STAThread]
+        static int Main(string[] args)
+        {
+            var options = args.ToList();
+            var answers = new Queue<DialogResult>();
+            int answerAt = options.IndexOf("--answers");
+            if (answerAt >= 0)
+            {
+                foreach (var a in options[answerAt + 1].Split(','))
+                    answers.Enqueue((DialogResult)Enum.Parse(typeof(DialogResult), a, true));
+                options.RemoveRange(answerAt, 2);
+            }
+            Shell shell;
+            try
+            {
+                shell = new Shell();
+            }
+            catch (InvalidOperationException ex)
+            {
+                Console.Error.WriteLine(ex.Message);
+                return 1;
+            }
+            string joined = string.Join(" ", options);
+            if (options.Count == 0 || joined.StartsWith("/"))
+                return Window(shell, joined);
+            var owner = new Form { Text = shell.RootName };
+            shell.Window = owner.Handle;
+            shell.Browsing += (path, flags) => Console.WriteLine($"browse {path}");
+            using (AnswerMessageBoxes(answers))
+                try
+                {
+                    return Command(shell, options);
+                }
+                catch (Exception ex) when (ex is DirectoryNotFoundException || ex is InvalidOperationException)
+                {
+                    Console.Error.WriteLine(ex.Message);
+                    return 1;
+                }
+        }
+
+        private static int Command(Shell shell, List<string> args)
+        {
+            string command = args[0];
+            var folder = args.Count > 1 && command != "rootmenu" && command != "properties" && command != "verb" ? (NSEFolder)shell.Resolve(args[1]) : shell.Root;
+            Func<int, NSEItem[]> items = from => args.Skip(from).TakeWhile(a => a != "--to").Select(a => shell.Resolve(FolderPath(args, command) + "\\" + a)).ToArray();
+            switch (command)
+            {
+                case "list":
+                    var children = shell.Children(folder);
+                    var columns = shell.Columns(folder);
+                    Console.WriteLine(string.Join("\t", columns.Select(c => c.Name)));
+                    foreach (var child in children)
+                        Console.WriteLine(string.Join("\t", columns.Select(c => shell.ColumnValue(child, c))) + (child is NSEFolder ? "\t<folder>" : string.Empty));
+                    return 0;
+                case "menu":
+                    Print(shell.Menu(folder, items(2)), "");
+                    return 0;
+                case "verb":
+                    folder = (NSEFolder)shell.Resolve(args[2]);
+                    shell.Execute(folder, items(3), args[1]);
+                    return 0;
+                case "open":
+                    shell.Open(folder, items(2));
+                    return 0;
+                case "copy":
+                    foreach (var written in shell.CopyOut(folder, items(2), args[args.IndexOf("--to") + 1]))
+                        Console.WriteLine(written);
+                    return 0;
+                case "rootmenu":
+                    foreach (ContextMenuExtension handler in shell.Handlers("ContextMenuHandlers"))
+                    {
+                        if (args.Count > 1)
+                            return handler.Invoke(args[1]) ? 0 : 1;
+                        foreach (var item in handler.QueryMenu().Items)
+                            Console.WriteLine(item.Separator ? "----" : $"{item.Text}\t[{item.Verb}]");
+                    }
+                    return 0;
+                case "properties":
+                    foreach (Control page in shell.Handlers("PropertySheetHandlers"))
+                        using (var form = new Form { Text = shell.RootName + " Properties", ClientSize = new Size(360, 200) })
+                        {
+                            page.Dock = DockStyle.Fill;
+                            form.Controls.Add(page);
+                            form.Show();
+                            Application.DoEvents();
+                            foreach (var list in page.Controls.OfType<ListView>())
+                                foreach (ListViewItem row in list.Items)
+                                    Console.WriteLine(string.Join("\t", row.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text)));
+                        }
+                    return 0;
+            }
+            Console.Error.WriteLine("unknown command " + command);
+            return 2;
+        }
+
+        private static string FolderPath(List<string> args, string command) => command == "verb" ? args[2] : args[1];
+
+        private static void Print(LogicNP.EZNamespaceExtensions.ShellMenu menu, string indent)
+        {
+            foreach (var item in menu.Items)
+            {
+                Console.WriteLine(item.Separator ? indent + "----" : $"{indent}{item.Text}\t[{item.Verb}]{(item.DefaultItem ? " default" : "")}{(item.Checked ? " checked" : "")}{(item.Enabled ? "" : " disabled")}");
+                if (item.HasSubMenu)
+                    Print(item.SubMenu, indent + "  ");
+            }
+        }
+
+        /// <summary>Prints each message box shown while the command runs and answers it.</summary>
+        private static IDisposable AnswerMessageBoxes(Queue<DialogResult> answers)
+        {
+            var timer = new Timer { Interval = 100 };
+            var seen = new HashSet<Form>();
+            timer.Tick += (sender, e) =>
+            {
+                foreach (var form in Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm" && seen.Add(f)).ToList())
+                {
+                    Console.WriteLine("message: " + form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(form));
+                    form.DialogResult = answers.Count > 0 ? answers.Dequeue() : DialogResult.OK;
+                }
+            };
+            timer.Start();
+            return timer;
+        }
+
+        /// <summary>Explorer's window on a folder ("/n,/e,<folder>", "/e,/select,<item>"), or on the root as the shell.</summary>
+        private static int Window(Shell shell, string arguments)
+        {
+            var parts = arguments.Split(new[] { ',' }, 4).Select(p => p.Trim()).ToList();
+            bool select = parts.Contains("/select");
+            string target = parts.LastOrDefault(p => !p.StartsWith("/"))?.Trim('"') ?? string.Empty;
+            string folder = target, item = null;
+            if (select && target.Contains("\\") && !target.TrimEnd('\\').EndsWith(shell.ClassId, StringComparison.OrdinalIgnoreCase))
+            {
+                folder = target.Substring(0, target.LastIndexOf('\\'));
+                item = target.Substring(target.LastIndexOf('\\') + 1);
+            }
+            Application.Run(new FolderWindow(shell, folder, item));
+            return 0;
+        }
+    }
+}

@@ -1,0 +1,180 @@
+// Stand-in for Windows Explorer, the host of the namespace extension: it finds the extension
+// registered below My Computer, creates its root folder as Explorer does, and browses it, in a
+// window or from the command line.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using LogicNP.EZNamespaceExtensions;
+using Microsoft.Win32;
+
+namespace Explorer
+{
+    /// <summary>The registered extension, its folders and what the shell does for them.</summary>
+    public class Shell : INSEHost
+    {
+        public const string MyComputer = "::{20D04FE0-3AEA-1069-A2D8-08002B30309D}";
+
+        public Shell()
+        {
+            using (var ns = Registry.LocalMachine.OpenSubKey(Registration.NameSpace.TrimEnd('\\')))
+            {
+                string clsid = ns?.GetSubKeyNames().FirstOrDefault() ?? throw new InvalidOperationException("No namespace extension is registered.");
+                ClassId = clsid.ToUpperInvariant();
+                Root = (NSEFolder)CreateRegistered(ClassId);
+                RootName = Root.GetNSETargetInfo()?.Name ?? (string)ns.OpenSubKey(clsid).GetValue(string.Empty);
+            }
+            NSEHost.Current = this;
+        }
+
+        public string ClassId { get; }
+        public NSEFolder Root { get; }
+        public string RootName { get; }
+        public IntPtr Window { get; set; }
+        public CommonDialogType HostType { get; set; } = CommonDialogType.NSE_COMMONDIALOGTYPE_OTHER;
+        public NSEDataObject Clipboard { get; set; }
+        public event Action<string, BrowseFlags> Browsing;
+        public event Action<NSEFolder> Refreshing;
+        public Func<NSEFolder, NSEItem[]> Selection { get; set; } = folder => new NSEItem[0];
+        public Func<NSEItem, string> AskNewName { get; set; } = item => null;
+
+        /// <summary>An instance of a registered class, loaded from the assembly its registration names.</summary>
+        public static object CreateRegistered(string clsid)
+        {
+            using (var server = Registry.ClassesRoot.OpenSubKey(@"CLSID\" + clsid + @"\InprocServer32"))
+            {
+                if (server == null)
+                    throw new InvalidOperationException($"The class {clsid} is not registered.");
+                var assembly = Assembly.LoadFrom(new Uri((string)server.GetValue("CodeBase")).LocalPath);
+                return Activator.CreateInstance(assembly.GetType((string)server.GetValue("Class"), true));
+            }
+        }
+
+        /// <summary>The handlers registered for the root's class under shellex.</summary>
+        public IEnumerable<object> Handlers(string kind)
+        {
+            using (var key = Registry.ClassesRoot.OpenSubKey(@"CLSID\" + ClassId + @"\shellex\" + kind))
+                return (key?.GetSubKeyNames() ?? new string[0]).Select(CreateRegistered).ToList();
+        }
+
+        public List<NSEItem> Children(NSEFolder folder)
+        {
+            var children = folder.GetChildren(new GetChildrenEventArgs(ChildrenType.NSE_CHILDRENTYPE_FOLDERS | ChildrenType.NSE_CHILDRENTYPE_NONFOLDERS, Window));
+            return children?.Cast<NSEItem>().ToList() ?? new List<NSEItem>();
+        }
+
+        /// <summary>The folder's columns, numbered as the shell numbers them.</summary>
+        public ShellColumn[] Columns(NSEFolder folder)
+        {
+            var columns = folder.GetColumns() ?? new ShellColumn[0];
+            for (int i = 0; i < columns.Length; i++)
+                columns[i].Index = i;
+            return columns;
+        }
+
+        public string ColumnValue(NSEItem item, ShellColumn column)
+        {
+            var value = new VARIANT();
+            return item.GetColumnValueEx(ref value, column) ? value.ToString() : string.Empty;
+        }
+
+        /// <summary>
+        /// The folder or item at the path: "DocuWare\Cabinet\Folder", Explorer's
+        /// "::{My Computer}\::{root}\..." or a path below the root.
+        /// </summary>
+        public NSEItem Resolve(string path)
+        {
+            var segments = path.Split(new[] { '\\', '/' }, StringSplitOptions.RemoveEmptyEntries).ToList();
+            segments.RemoveAll(s => s.StartsWith("::"));
+            if (segments.Count > 0 && segments[0].Equals(RootName, StringComparison.OrdinalIgnoreCase))
+                segments.RemoveAt(0);
+            NSEItem current = Root;
+            foreach (var segment in segments)
+            {
+                var folder = current as NSEFolder ?? throw new DirectoryNotFoundException(path);
+                current = Children(folder).FirstOrDefault(c => c.GetDisplayName().Equals(segment, StringComparison.OrdinalIgnoreCase))
+                    ?? throw new DirectoryNotFoundException($"{segment} is not in {folder.GetDisplayName()}");
+            }
+            return current;
+        }
+
+        public ShellMenu Menu(NSEFolder folder, NSEItem[] children)
+        {
+            var e = new GetMenuitemsEventArgs(children);
+            folder.GetMenuItems(e);
+            return e.Menu;
+        }
+
+        public static ShellMenuItem Find(ShellMenu menu, string verb)
+        {
+            foreach (var item in menu.Items)
+            {
+                if (item.Verb == verb)
+                    return item;
+                var sub = item.HasSubMenu ? Find(item.SubMenu, verb) : null;
+                if (sub != null)
+                    return sub;
+            }
+            return null;
+        }
+
+        /// <summary>Runs the verb as the menu item offers it (or as the shell's own verb).</summary>
+        public void Execute(NSEFolder folder, NSEItem[] children, string verb)
+        {
+            var item = Find(Menu(folder, children), verb) ?? new ShellMenuItem { Verb = verb };
+            if (!item.Enabled)
+                throw new InvalidOperationException($"{verb} is not enabled here.");
+            folder.OnExecuteMenuItem(new ExecuteMenuitemsEventArgs(children, item, Window));
+        }
+
+        /// <summary>A double-click: a folder is browsed, anything else goes to the folder's open handler.</summary>
+        public void Open(NSEFolder folder, NSEItem[] children)
+        {
+            if (children.Length == 1 && children[0] is NSEFolder target)
+                Browse(target.GetDisplayNameEx(DisplayNameFlags.ForParsing), Window, BrowseFlags.NSE_BROWSE_FLAG_DEFAULT);
+            else
+                folder.OnOpen(new ExecuteMenuitemsEventArgs(children, new ShellMenuItem { Verb = "open" }, Window));
+        }
+
+        /// <summary>Copies the items and pastes them into a folder on disk, as the shell does with a copy.</summary>
+        public List<string> CopyOut(NSEFolder folder, NSEItem[] children, string target)
+        {
+            Execute(folder, children, "copy");
+            var written = new List<string>();
+            foreach (var child in Clipboard?.Children ?? new NSEItem[0])
+            {
+                var descriptor = child.GetFileDescriptor();
+                string path = Path.Combine(target, descriptor.FileName);
+                if (descriptor.Attributes.HasFlag(FileAttributes.Directory))
+                    Directory.CreateDirectory(path);
+                else
+                    using (var source = child.GetStream())
+                    using (var file = File.Create(path))
+                        source?.CopyTo(file);
+                written.Add(path);
+            }
+            return written;
+        }
+
+        public void Browse(string path, IntPtr hWnd, BrowseFlags flags) => Browsing?.Invoke(path, flags);
+        public void AddChild(NSEFolder folder, NSEItem item) => Refreshing?.Invoke(folder);
+        public void Refresh(NSEFolder folder) => Refreshing?.Invoke(folder);
+        public void Select(NSEItem item, ItemSelectionCommand command)
+        {
+            if (command == ItemSelectionCommand.NSE_SELECTIONCOMMAND_ENTER_RENAME)
+                BeginRename(item, Window);
+        }
+        public void Removed(NSEItem item) => Refreshing?.Invoke(null);
+        public NSEItem[] GetSelectedItems(NSEFolder folder) => Selection(folder);
+
+        /// <summary>The shell asks for the new name; the item takes it or refuses.</summary>
+        public void BeginRename(NSEItem item, IntPtr hWnd)
+        {
+            string name = AskNewName(item);
+            if (!string.IsNullOrEmpty(name))
+                item.OnChangeName(new ChangeNameEventArgs(name, hWnd));
+        }
+    }
+}
