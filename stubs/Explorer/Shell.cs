@@ -91,11 +91,14 @@ namespace Explorer
             if (segments.Count > 0 && segments[0].Equals(RootName, StringComparison.OrdinalIgnoreCase))
                 segments.RemoveAt(0);
             NSEItem current = Root;
-            foreach (var segment in segments)
+            for (int i = 0; i < segments.Count; i++)
             {
                 var folder = current as NSEFolder ?? throw new DirectoryNotFoundException(path);
-                current = Children(folder).FirstOrDefault(c => c.GetDisplayName().Equals(segment, StringComparison.OrdinalIgnoreCase))
-                    ?? throw new DirectoryNotFoundException($"{segment} is not in {folder.GetDisplayName()}");
+                // Folders on the way are found among the subfolders; only the last name may be an item.
+                Func<ChildrenType, NSEItem> find = type => (folder.GetChildren(new GetChildrenEventArgs(type, Window))?.Cast<NSEItem>() ?? new NSEItem[0])
+                    .FirstOrDefault(c => c.GetDisplayName().Equals(segments[i], StringComparison.OrdinalIgnoreCase));
+                current = find(ChildrenType.NSE_CHILDRENTYPE_FOLDERS) ?? (i == segments.Count - 1 ? find(ChildrenType.NSE_CHILDRENTYPE_NONFOLDERS) : null)
+                    ?? throw new DirectoryNotFoundException($"{segments[i]} is not in {folder.GetDisplayName()}");
             }
             return current;
         }

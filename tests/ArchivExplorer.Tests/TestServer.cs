@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using Telmevio.Common;
+using Telmevio.Configuration.Legacy;
 
 namespace ArchivExplorer.Tests
 {
@@ -24,6 +26,36 @@ namespace ArchivExplorer.Tests
             Environment.SetEnvironmentVariable("DW_SERVER_ROOT", Root);
             if (File.Exists(ConfigFile))
                 File.Delete(ConfigFile);
+        }
+
+        /// <summary>Two configurations as the admin tool writes them: "Rechnungen\Eingang" and "Verträge".</summary>
+        protected static Settings WriteAdminConfiguration(bool withStoreDialog = true)
+        {
+            var s = new Settings("ArchivExplorer");
+            s.SaveSetting("USER", "admin");
+            s.SaveSetting("PASSWORD", Crypt.QuickEncrypt("admin"));
+            s.SaveSetting("SERVER", "dwserver");
+            s.SaveSetting("ORGANISATION", "Telmevio");
+            s.SaveSetting("LANGUAGE", "0");
+            s.SaveSetting("SETTINGS", "Rechnungen\\Eingang;Verträge");
+            s.SaveSetting("Rechnungen\\Eingang", "Config1", "ConfigurationNames");
+            s.SaveSetting("Verträge", "Config2", "ConfigurationNames");
+            foreach (var kv in new[] {
+                new[] { "GUID", Invoices.ToString() }, new[] { "TREE", "COMPANY,DOCTYPE" }, new[] { "FILENAME", "DOCNO" },
+                new[] { "TIFASPDF", "True" }, new[] { "SHOWSTOREDIALOG", "False" }, new[] { "SHOWDELETEEMPTY", "True" },
+                new[] { "DIALOGID", "a1b2c3d4-1000-4000-8000-000000000011" }, new[] { "DIALOGIDSEARCH", "" },
+                new[] { "DIALOGIDS", withStoreDialog ? "a1b2c3d4-3000-4000-8000-000000000011" : "" }, new[] { "DIALOGIDI", "a1b2c3d4-2000-4000-8000-000000000011" },
+                new[] { "SELECTIV", "True" }, new[] { "WEBCLIENTURL", "http://dwserver/DocuWare/Platform/WebClient" },
+                new[] { "COLUMNS", "DOCDATE,AMOUNT" }, new[] { "COLUMNSTEXT", "Belegdatum,Betrag" }, new[] { "COLUMNFORMATS", "Date,Decimal" },
+                new[] { "SHOWCHECKEDOUT", "True" }, new[] { "SHOWEMPTYFOLDERS", "False" }, new[] { "FOLDERSASINDEX", "True" },
+                new[] { "HIDESYSTEM", "False" }, new[] { "EXTENSIONFIELD", "EXT" }, new[] { "DEFAULTCLICK", "5" },
+                new[] { "PROPERTYCREATIONDATE", "DOCDATE" }, new[] { "WEBCLIENTDIALOGS", "True" }, new[] { "WEBBASKETNAME", "Web basket" } })
+                s.SaveSetting(kv[0], kv[1], "Config1");
+            s.SaveSetting("GUID", Contracts.ToString(), "Config2");
+            s.SaveSetting("TREE", "COMPANY", "Config2");
+            s.SaveSetting("DIALOGID", "b1b2c3d4-1000-4000-8000-000000000012", "Config2");
+            s.SaveSetting("DIALOGIDI", "b1b2c3d4-2000-4000-8000-000000000012", "Config2");
+            return s;
         }
 
         public virtual void Dispose()

@@ -1,0 +1,203 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Explorer;
+using LogicNP.EZNamespaceExtensions;
+using Microsoft.Win32;
+using Telmevio.ArchiveXplorer;
+using Telmevio.Docuware;
+using Telmevio.Docuware.PlatformServices;
+using Xunit;
+
+namespace ArchivExplorer.Tests
+{
+    /// <summary>
+    /// The Explorer extension as the shell runs it: registered, loaded from the registry by the
+    /// Explorer stand-in, browsed against a copy of the demo server. The licence check refuses;
+    /// listing the root connects, and everything after starts behind the check's message.
+    /// </summary>
+    public class ExtensionTests : TestServer
+    {
+        private readonly Shell _shell;
+        private readonly List<string> _messages = new List<string>();
+        private readonly List<string> _browsed = new List<string>();
+        private const string Cabinet = @"DocuWare\Rechnungen\Eingang";
+
+        public ExtensionTests()
+        {
+            var settings = WriteAdminConfiguration();
+            settings.SaveSetting("MAXRESULTS", "2", "Config1");
+            settings.SaveSetting("TREE", "COMPANY,DOCTYPE,RATE", "Config1");
+            settings.SaveSetting("SHOWEMPTYFOLDERS", "True", "Config1");
+            LegacySettingsProvider.Configs.Initialize(true, false);
+            ArchiveXplorerFolder.LastMaxCount = 0;
+            // Local copies and recent locations of earlier tests are gone.
+            foreach (var folder in new[] { Environment.SpecialFolder.LocalApplicationData, Environment.SpecialFolder.ApplicationData })
+                foreach (var entry in new[] { "ArchiveXplorer", "UserConfig.config" }.Select(e => Path.Combine(Environment.GetFolderPath(folder), e)))
+                    if (Directory.Exists(entry)) DeleteTree(entry); else File.Delete(entry);
+            NSEFolder.RegisterExtension(typeof(ArchiveXplorerFolder));
+            RootContextMenuExtension.Register(typeof(RootContextMenuExtension));
+            RootProperties.Register(typeof(RootProperties));
+            _shell = new Shell();
+            _shell.Browsing += (path, flags) => _browsed.Add(path);
+            Host(() => _shell.Children(_shell.Root));
+        }
+
+        private static void DeleteTree(string folder)
+        {
+            foreach (var file in Directory.GetFiles(folder, "*", SearchOption.AllDirectories))
+                File.SetAttributes(file, FileAttributes.Normal);
+            Directory.Delete(folder, true);
+        }
+
+        public override void Dispose()
+        {
+            ArchiveXplorerFolder.Dms.Logout();
+            NSEFolder.UnregisterExtension(typeof(ArchiveXplorerFolder));
+            base.Dispose();
+        }
+
+        /// <summary>Runs a host call, answering (and keeping) the messages it shows.</summary>
+        private T Host<T>(Func<T> call, Action<Form> onForm = null, params DialogResult[] answers)
+        {
+            T result = default(T);
+            _messages.AddRange(UiDriver.Drive(() => result = call(), onForm, answers));
+            return result;
+        }
+
+        private List<string> Names(string path) => Host(() => _shell.Children((NSEFolder)_shell.Resolve(path))).Select(c => c.GetDisplayName()).ToList();
+
+        private NSEItem[] Items(string folder, params string[] names) => names.Select(n => Host(() => _shell.Resolve(folder + "\\" + n))).ToArray();
+
+        [Fact]
+        public void RegistrationMakesTheRootFindableAndUnregistrationRemovesIt()
+        {
+            using (var approved = Registry.LocalMachine.OpenSubKey(Registration.Approved))
+                Assert.Equal("DocuWare", approved.GetValue("{0C83238F-AE09-4467-89C1-5280BDD0A319}"));
+            Assert.Equal(("DocuWare", "{0C83238F-AE09-4467-89C1-5280BDD0A319}"), (_shell.RootName, _shell.ClassId));
+            NSEFolder.UnregisterExtension(typeof(ArchiveXplorerFolder));
+            Assert.Throws<InvalidOperationException>(() => new Shell());
+            NSEFolder.RegisterExtension(typeof(ArchiveXplorerFolder));
+            RootContextMenuExtension.Register(typeof(RootContextMenuExtension));
+        }
+
+        [Fact]
+        public void RootListsProfilesGroupsAndSystemFolders()
+        {
+            Assert.Equal(new[] { "Search results", "Version history", "Recent locations", "Rechnungen", "Verträge" }, Names("DocuWare"));
+            Assert.Equal(new[] { "Eingang" }, Names(@"DocuWare\Rechnungen"));
+        }
+
+        [Fact]
+        public void TreeLevelsListTheServersValuesAndEmptyFolders()
+        {
+            Assert.Equal(new[] { "Fischer KG", "Müller GmbH", "Schmidt & Co", "Weber AG" }, Names(Cabinet));
+            Assert.Contains("licence", _messages.Last());
+            var proxy = new PlatformServicesProxy { DocuwareServer = "dwserver", UserName = "admin", Password = "admin" };
+            proxy.Login("");
+            var index = proxy.NewMetadataList(Invoices);
+            index.SetValue("COMPANY", "Weber AG", false);
+            index.SetValue("RATE", "16", false);
+            proxy.StoreDbRecord(Invoices, index);
+            Assert.Equal(new[] { "Angebot", "Lieferschein", "Rechnung", "*" }, Names(Cabinet + @"\Weber AG"));
+            Assert.Equal(new[] { "16" }, Names(Cabinet + @"\Weber AG\*"));
+        }
+
+        [Fact]
+        public void FolderListsItsDocumentsWithColumnsAndShowsMoreOnRequest()
+        {
+            string folder = Cabinet + @"\Weber AG\Rechnung\7";
+            var documents = Host(() => _shell.Children((NSEFolder)_shell.Resolve(folder)));
+            // The extension field names RE-1018's type; the TIF-only RE-1006 is shown as PDF.
+            Assert.Equal(new[] { "RE-1006.pdf", "RE-1018.tif", "Show more documents" }, documents.Select(d => d.GetDisplayName()));
+            var columns = _shell.Columns(Host(() => (NSEFolder)_shell.Resolve(folder)));
+            Assert.Equal(new[] { "Name", "Size", "Type", "Belegdatum", "Betrag", "Modified", "Modified by", "Stored", "Stored by" }, columns.Select(c => c.Name));
+            Assert.Equal((new DateTime(2026, 7, 7), "admin"), (DateTime.Parse(_shell.ColumnValue(documents[0], columns[3])), _shell.ColumnValue(documents[0], columns[8])));
+            Assert.True(long.Parse(_shell.ColumnValue(documents[0], columns[1])) > 0);
+            Host(() => { _shell.Open((NSEFolder)_shell.Resolve(folder), new[] { documents[2] }); return 0; }, form => form.Controls.Find("btnShowMore", true).OfType<Button>().Single().PerformClick());
+            Assert.Equal(3, Names(folder).Count(n => n.StartsWith("RE-")));
+        }
+
+        [Fact]
+        public void OpenDownloadsTheDocumentReadOnlyAndRemembersTheLocation()
+        {
+            string folder = @"DocuWare\Verträge\Weber AG";
+            Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(folder), Items(folder, "2.txt"), "actionOpen"); return 0; });
+            string local = Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "2.txt", SearchOption.AllDirectories).Single();
+            Assert.True(new FileInfo(local).IsReadOnly);
+            Assert.Equal("VE-1002 Weber AG", File.ReadAllText(local).Trim());
+            // The location is remembered and browses like the folder itself.
+            Assert.Equal(new[] { "Verträge" }, Names(@"DocuWare\Recent locations"));
+            Assert.Equal(new[] { "Weber AG" }, Names(@"DocuWare\Recent locations\Verträge"));
+            Assert.Equal(new[] { "2.txt", "6.txt" }, Names(@"DocuWare\Recent locations\Verträge\Weber AG"));
+        }
+
+        [Fact]
+        public void SearchShowsItsHitsInTheSearchFolder()
+        {
+            Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(Cabinet), Items(Cabinet, "Fischer KG"), "actionSearch"); return 0; },
+                form => ((Button)form.Controls.Find("btnCommit", true)[0]).PerformClick());
+            Assert.EndsWith(@"\Search results", _browsed.Last());
+            // Fischer KG has 9 documents; the first MAXRESULTS of them are listed.
+            Assert.Equal(new[] { "RE-1003.pdf", "RE-1007.pdf", "Show more documents" }, Names(@"DocuWare\Search results"));
+        }
+
+        [Fact]
+        public void VersionHistoryListsEveryVersion()
+        {
+            var proxy = new PlatformServicesProxy { DocuwareServer = "dwserver", UserName = "admin", Password = "admin" };
+            proxy.Login("");
+            string file = Path.Combine(Root, "v2.txt");
+            File.WriteAllText(file, "second");
+            proxy.StoreDocumentVersion(Contracts, new Document { DocumentId = 2, Files = new List<string> { file } }, new DocumentVersion(2, 0));
+            string folder = @"DocuWare\Verträge\Weber AG";
+            Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(folder), Items(folder, "7.txt"), "actionShowVersionHistory"); return 0; });
+            Assert.Equal(2, Names(@"DocuWare\Version history").Count);
+        }
+
+        [Fact]
+        public void ShowCheckedOutToggleAndRootMenuReloadAndDisconnect()
+        {
+            var proxy = new PlatformServicesProxy { DocuwareServer = "dwserver", UserName = "admin", Password = "admin" };
+            proxy.Login("");
+            proxy.CheckoutDocument(Invoices, 1);
+            string folder = Cabinet + @"\Schmidt & Co\Lieferschein\19";
+            Assert.Contains("RE-1001.docx", Names(folder));
+            Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(Cabinet + @"\Schmidt & Co\Lieferschein"), Items(Cabinet + @"\Schmidt & Co\Lieferschein", "19"), "actionShowCheckedOut"); return 0; });
+            Assert.DoesNotContain("RE-1001.docx", Names(folder));
+            var menu = (LogicNP.EZShellExtensions.ContextMenuExtension)_shell.Handlers("ContextMenuHandlers").Single();
+            new Telmevio.Configuration.Legacy.Settings("ArchivExplorer").SaveSetting("SETTINGS", "Verträge");
+            Assert.True(menu.Invoke("refreshsettings"));
+            Assert.Equal(new[] { "Search results", "Version history", "Recent locations", "Verträge" }, Names("DocuWare"));
+            Assert.True(menu.Invoke("disconnect"));
+            Assert.False(ArchiveXplorerFolder.Dms.IsConnected);
+        }
+
+        [Fact]
+        public void CopyWritesTheDocumentsIntoAFolder()
+        {
+            string target = Path.Combine(Root, "copied");
+            Directory.CreateDirectory(target);
+            string folder = Cabinet + @"\Weber AG\Angebot\7";
+            var written = Host(() => _shell.CopyOut((NSEFolder)_shell.Resolve(folder), Items(folder, "RE-1002.pdf"), target));
+            Assert.Equal(Path.Combine(target, "RE-1002.pdf"), written.Single());
+            Assert.Equal("%PDF", System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(written.Single()), 0, 4));
+        }
+
+        [Fact]
+        public void PropertyPageShowsProductCompanyAndVersion()
+        {
+            var page = (Control)_shell.Handlers("PropertySheetHandlers").Single();
+            using (var form = new Form())
+            {
+                form.Controls.Add(page);
+                form.Show();
+                Application.DoEvents();
+                var rows = page.Controls.OfType<ListView>().Single().Items.Cast<ListViewItem>().Select(r => r.SubItems[1].Text).ToList();
+                Assert.Equal(new[] { "ArchivExplorer", "Telmevio", "3.0.0.0" }, rows);
+            }
+        }
+    }
+}
