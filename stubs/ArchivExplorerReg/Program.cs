@@ -21,9 +21,17 @@ static class Program
         int failures = 0;
         foreach (var arg in args.Skip(1))
         {
-            string path = File.Exists(arg) ? arg : arg.Replace('\\', '/');
+            // The admin tool builds Windows paths; the assembly's folder must be found for its references.
+            string path = File.Exists(arg.Replace('\\', '/')) ? arg.Replace('\\', '/') : arg;
             try
             {
+                // What the assembly references is found beside it, wherever this program was started from.
+                string folder = Path.GetDirectoryName(Path.GetFullPath(path));
+                AppDomain.CurrentDomain.AssemblyResolve += (sender, e) =>
+                {
+                    string file = Path.Combine(folder, new AssemblyName(e.Name).Name + ".dll");
+                    return File.Exists(file) ? Assembly.LoadFrom(file) : null;
+                };
                 var assembly = Assembly.LoadFrom(path);
                 bool assemblyVisible = assembly.GetCustomAttribute<ComVisibleAttribute>()?.Value ?? true;
                 foreach (var type in assembly.GetTypes().Where(t => t.IsClass && t.IsPublic && (t.GetCustomAttribute<ComVisibleAttribute>()?.Value ?? assemblyVisible)))

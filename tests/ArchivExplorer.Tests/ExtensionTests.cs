@@ -138,7 +138,7 @@ namespace ArchivExplorer.Tests
         public void SearchShowsItsHitsInTheSearchFolder()
         {
             Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(Cabinet), Items(Cabinet, "Fischer KG"), "actionSearch"); return 0; },
-                form => ((Button)form.Controls.Find("btnCommit", true)[0]).PerformClick());
+                form => form.Controls.Find("btnCommit", true).OfType<Button>().FirstOrDefault()?.PerformClick());
             Assert.EndsWith(@"\Search results", _browsed.Last());
             // Fischer KG has 9 documents; the first MAXRESULTS of them are listed.
             Assert.Equal(new[] { "RE-1003.pdf", "RE-1007.pdf", "Show more documents" }, Names(@"DocuWare\Search results"));
