@@ -1965,7 +1965,7 @@ namespace Telmevio.ArchiveXplorer
                             // OkAll stops further prompts, and OkIndividual asks again for the
                             // next file.
                             showstoreDialog = result == FieldDialogResult.OkAll;
-                            presetFields = newPresetFields;
+                            presetFields = batchCollection = newPresetFields;
                         }
                         if (result == FieldDialogResult.Skip) continue;
                         // Abort ends the loop, and the finally block still clears the temp files.
@@ -2663,7 +2663,8 @@ namespace Telmevio.ArchiveXplorer
             if (sourcePath.Length > 0 && path.StartsWith(sourcePath))
                 path = path.Substring(sourcePath.Length);
 
-            string[] folders = path.Split(new char[] { Path.DirectorySeparatorChar }, StringSplitOptions.RemoveEmptyEntries);
+            // Disk paths use the system's separator and archive paths a backslash.
+            string[] folders = path.Split(new char[] { Path.DirectorySeparatorChar, '\\' }, StringSplitOptions.RemoveEmptyEntries);
 
             int i = 0;
             // Tree levels from this folder down are filled from the folder segments. Levels

@@ -222,8 +222,9 @@ public class ArchiveXplorerItem : NSEItem
 
 	public override void DragDrop(NSEDragEventArgs e)
 	{
-		string[] files = (string[])e.Data.GetData(DataFormats.FileDrop);
-		ArchiveXplorerFolder.UpdateDocument(DocId, files.ToList(), CurrentProfile);
+		string[] files = e.Data.GetData(DataFormats.FileDrop) as string[];
+		if (files != null)
+			ArchiveXplorerFolder.UpdateDocument(DocId, files.ToList(), CurrentProfile);
 	}
 
 	public override void DragEnter(NSEDragEventArgs e)

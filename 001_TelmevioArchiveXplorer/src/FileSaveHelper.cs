@@ -188,7 +188,7 @@ internal class FileSaveHelper
                 Telmevio.ArchiveXplorer.Properties.Resources.AXP_SaveFile_ErrorTitle,
                 MessageBoxButtons.OK,
                 MessageBoxIcon.Error);
-        else if(_documentId  == 0)
+        else if(_documentId  <= 0)
             MessageBox.Show(
                 Telmevio.ArchiveXplorer.Properties.Resources.AXP_SaveFile_DmsErrorMsg,
                 Telmevio.ArchiveXplorer.Properties.Resources.AXP_SaveFile_ErrorTitle,

@@ -6,7 +6,7 @@ using LogicNP.EZNamespaceExtensions;
 
 namespace Explorer
 {
-    /// <summary>A window on one folder: its items with their columns, their menus, open and refresh.</summary>
+    /// <summary>A window on one folder: its items with their columns, their menus, open, drop and refresh.</summary>
     public class FolderWindow : Form
     {
         private readonly Shell _shell;
@@ -29,6 +29,12 @@ namespace Explorer
             _list.DoubleClick += (sender, e) => _shell.Open(_folder, Selected());
             _list.MouseUp += (sender, e) => { if (e.Button == MouseButtons.Right) ShowMenu(e.Location); };
             _list.SelectedIndexChanged += (sender, e) => _folder?.OnSelectionChanged();
+            _list.DragEnter += (sender, e) => e.Effect = e.Data.GetDataPresent(DataFormats.FileDrop) ? DragDropEffects.Copy : DragDropEffects.None;
+            _list.DragDrop += (sender, e) =>
+            {
+                var row = _list.GetItemAt(_list.PointToClient(new Point(e.X, e.Y)).X, _list.PointToClient(new Point(e.X, e.Y)).Y);
+                _shell.Drop((NSEItem)row?.Tag ?? _folder, Shell.FileData((string[])e.Data.GetData(DataFormats.FileDrop)), e.KeyState);
+            };
             _address.KeyDown += (sender, e) => { if (e.KeyCode == Keys.Enter) Show(_address.Text, null); };
             KeyDown += (sender, e) => { if (e.KeyCode == Keys.F5) Show(_address.Text, null); };
             Load += (sender, e) => Show(path, select);

@@ -3,7 +3,9 @@
 // a window on that folder. Commands work the extension from the command line:
 //   list <folder> | menu <folder> [items] | verb <verb> <folder> [items] | open <folder> <item>
 //   copy <folder> <item>... --to <dir> | rootmenu [verb] | properties
-// Message boxes the extension shows are printed and answered (--answers yes,no,... then OK).
+//   drop|paste <folder> [--on <item>] [--contents] <file>... | rename <folder> <item> <name>
+//   newfolder <folder> <name> | save <folder> <file> (a Save dialog) | opendialog <folder> <item>...
+// Message boxes the extension shows are printed; those with a choice are answered (--answers yes,no,...), the rest with OK.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -86,6 +88,38 @@ namespace Explorer
                     foreach (var written in shell.CopyOut(folder, items(2), args[args.IndexOf("--to") + 1]))
                         Console.WriteLine(written);
                     return 0;
+                case "drop":
+                case "paste":
+                    bool contents = args.Remove("--contents");
+                    int on = args.IndexOf("--on");
+                    NSEItem target = on > 0 ? shell.Resolve(args[1] + "\\" + args[on + 1]) : folder;
+                    if (on > 0)
+                        args.RemoveRange(on, 2);
+                    var data = contents ? Shell.ContentData(args.Skip(2)) : Shell.FileData(args.Skip(2));
+                    if (command == "drop")
+                        shell.Drop(target, data);
+                    else
+                    {
+                        shell.Clipboard = data;
+                        shell.Execute(folder, new NSEItem[0], "paste");
+                    }
+                    return 0;
+                case "rename":
+                case "newfolder":
+                    string newName = args.Last();
+                    shell.AskNewName = item => newName;
+                    shell.Execute(folder, command == "rename" ? new[] { shell.Resolve(args[1] + "\\" + args[2]) } : new NSEItem[0], command == "rename" ? "rename" : "actionNewFolder");
+                    return 0;
+                case "save":
+                    int shown = _messages;
+                    shell.SaveDialog(folder, args[2]);
+                    for (var until = DateTime.Now.AddSeconds(60); _messages == shown && DateTime.Now < until; System.Threading.Thread.Sleep(50))
+                        Application.DoEvents();
+                    return 0;
+                case "opendialog":
+                    foreach (var path in shell.OpenDialog(folder, items(2)))
+                        Console.WriteLine(path);
+                    return 0;
                 case "rootmenu":
                     foreach (ContextMenuExtension handler in shell.Handlers("ContextMenuHandlers"))
                     {
@@ -113,6 +147,8 @@ namespace Explorer
             return 2;
         }
 
+        private static int _messages;
+
         private static string FolderPath(List<string> args, string command) => command == "verb" ? args[2] : args[1];
 
         private static void Print(LogicNP.EZNamespaceExtensions.ShellMenu menu, string indent)
@@ -125,7 +161,7 @@ namespace Explorer
             }
         }
 
-        /// <summary>Prints each message box shown while the command runs and answers it.</summary>
+        /// <summary>Prints each message box shown while the command runs and answers it (a box with only OK takes no answer).</summary>
         private static IDisposable AnswerMessageBoxes(Queue<DialogResult> answers)
         {
             var timer = new Timer { Interval = 100 };
@@ -134,8 +170,10 @@ namespace Explorer
             {
                 foreach (var form in Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm" && seen.Add(f)).ToList())
                 {
+                    _messages++;
                     Console.WriteLine("message: " + form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(form));
-                    form.DialogResult = answers.Count > 0 ? answers.Dequeue() : DialogResult.OK;
+                    bool choice = (MessageBoxButtons)form.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form) != MessageBoxButtons.OK;
+                    form.DialogResult = choice && answers.Count > 0 ? answers.Dequeue() : DialogResult.OK;
                 }
             };
             timer.Start();

@@ -161,6 +161,59 @@ namespace Explorer
             return written;
         }
 
+        /// <summary>Files on disk as the shell hands them to a drop or a paste.</summary>
+        public static NSEDataObject FileData(IEnumerable<string> paths)
+        {
+            var data = new NSEDataObject();
+            data.SetData(DataFormats.FileDrop, paths.Select(Path.GetFullPath).ToArray());
+            return data;
+        }
+
+        /// <summary>Files that exist only as data, as a mail program drags its attachments.</summary>
+        public static NSEDataObject ContentData(IEnumerable<string> paths)
+        {
+            var data = new NSEDataObject();
+            var files = paths.ToArray();
+            data.SetFileContents(files.Select(f => new FileDescriptor { FileName = Path.GetFileName(f), FileSize = new FileInfo(f).Length }).ToArray(),
+                files.Select(f => (Stream)new MemoryStream(File.ReadAllBytes(f))).ToArray());
+            return data;
+        }
+
+        /// <summary>Drags the data over a folder or an item and drops it there (key state 4 = Shift, 8 = Ctrl).</summary>
+        public void Drop(NSEItem target, NSEDataObject data, int keyState = 0)
+        {
+            var e = new NSEDragEventArgs(data, DragDropEffects.None, keyState, Window);
+            target.DragEnter(e);
+            target.DragOver(e);
+            if (e.Effect != DragDropEffects.None)
+                target.DragDrop(e);
+        }
+
+        /// <summary>
+        /// Another program's Save dialog on the folder: the dialog asks the folder where files go,
+        /// reports OK with the typed name, and the program writes its file there.
+        /// </summary>
+        public void SaveDialog(NSEFolder folder, string source)
+        {
+            HostType = CommonDialogType.NSE_COMMONDIALOGTYPE_SAVE;
+            string name = Path.GetFileName(source);
+            string directory = folder.GetDisplayNameEx(DisplayNameFlags.NSE_DISPLAYNAME_FILESYSPATH);
+            folder.OnCommonDialogOKButtonClicked(new CommonDialogOKButtonClickedEventArgs(name));
+            // The program writes its file once the dialog has closed.
+            System.Threading.Thread.Sleep(500);
+            File.Copy(source, Path.Combine(directory, name), true);
+        }
+
+        /// <summary>Another program's Open dialog: the chosen items are selected, OK is reported, and the paths the program opens are returned.</summary>
+        public List<string> OpenDialog(NSEFolder folder, NSEItem[] items)
+        {
+            HostType = CommonDialogType.NSE_COMMONDIALOGTYPE_OPEN;
+            Selection = f => items;
+            folder.OnSelectionChanged();
+            folder.OnCommonDialogOKButtonClicked(new CommonDialogOKButtonClickedEventArgs(string.Join(" ", items.Select(i => "\"" + i.GetDisplayName() + "\""))));
+            return items.Select(i => i.GetDisplayNameEx(DisplayNameFlags.ForParsing)).ToList();
+        }
+
         public void Browse(string path, IntPtr hWnd, BrowseFlags flags) => Browsing?.Invoke(path, flags);
         public void AddChild(NSEFolder folder, NSEItem item) => Refreshing?.Invoke(folder);
         public void Refresh(NSEFolder folder) => Refreshing?.Invoke(folder);

@@ -17,9 +17,16 @@ typedef struct { int reserved; char *subject; char *noteText; char *messageType;
 
 static int copy(const char *from, const char *to)
 {
-    char buffer[65536];
+    char buffer[65536], source[4096], *c;
     size_t n;
-    FILE *in = fopen(from, "rb"), *out = in ? fopen(to, "wb") : NULL;
+    FILE *in, *out;
+    /* Paths from Mono may be written with backslashes (MONO_IOMAP maps them for managed code only). */
+    snprintf(source, sizeof source, "%s", from);
+    for (c = source; *c; c++)
+        if (*c == '\\')
+            *c = '/';
+    in = fopen(source, "rb");
+    out = in ? fopen(to, "wb") : NULL;
     if (!out)
     {
         if (in) fclose(in);

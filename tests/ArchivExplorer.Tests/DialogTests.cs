@@ -153,8 +153,8 @@ namespace ArchivExplorer.Tests
                     return;
                 }
                 // The file dialog: the name typed into its name box, then Open.
-                AllControls(form).OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown && c.GetType() == typeof(ComboBox)).Text = files[2];
-                AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "Open").PerformClick();
+                UiDriver.AllControls(form).OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown && c.GetType() == typeof(ComboBox)).Text = files[2];
+                UiDriver.AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "Open").PerformClick();
             });
             Assert.Equal(DialogResult.OK, dialog.DialogResult);
             Assert.Equal(files, dialog.GetDocumentFiles());
@@ -162,11 +162,6 @@ namespace ArchivExplorer.Tests
             var empty = new DocumentEditingDialog();
             var texts = UiDriver.Drive(() => empty.ShowDialog(), form => { form.Press("btnOk"); form.Press("btnCancel"); });
             Assert.Equal(new[] { "A document needs at least one file." }, texts);
-        }
-
-        private static IEnumerable<Control> AllControls(Control parent)
-        {
-            return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(AllControls(c)));
         }
 
         [Fact]

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
+using System.Threading;
 using System.Windows.Forms;
 
 namespace ArchivExplorer.Tests
@@ -9,17 +10,23 @@ namespace ArchivExplorer.Tests
     /// <summary>Drives modal windows as a user would: answers message boxes and hands other windows to a handler.</summary>
     public static class UiDriver
     {
+        private static int _shown;
+
+        /// <summary>How many message boxes have been answered so far.</summary>
+        public static int MessagesShown => _shown;
+
         /// <summary>
-        /// Runs the action; every message box it shows, on any thread, is answered in turn with the
-        /// given answers (then OK), every other new window is handed once to onForm on its own
+        /// Runs the action; every message box with a choice that it shows, on any thread, is
+        /// answered in turn with the given answers (then OK), other boxes with OK, every other new window is handed once to onForm on its own
         /// thread. Returns the message texts.
         /// </summary>
         public static List<string> Drive(Action action, Action<Form> onForm = null, params DialogResult[] answers)
         {
             var texts = new List<string>();
             Exception failure = null;
+            int asked = 0;
             var seen = new HashSet<Form>(Application.OpenForms.Cast<Form>());
-            System.Threading.TimerCallback look = state =>
+            TimerCallback look = state =>
             {
                 List<Form> forms;
                 try
@@ -41,8 +48,11 @@ namespace ArchivExplorer.Tests
                         {
                             if (form.GetType().Name == "MessageBoxForm")
                             {
+                                Interlocked.Increment(ref _shown);
                                 texts.Add((string)form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form));
-                                form.DialogResult = answers.Length >= texts.Count ? answers[texts.Count - 1] : DialogResult.OK;
+                                // Only a box with a choice takes the next answer; one with OK alone is confirmed.
+                                bool choice = (MessageBoxButtons)form.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form) != MessageBoxButtons.OK;
+                                form.DialogResult = choice && asked < answers.Length ? answers[asked++] : DialogResult.OK;
                             }
                             else
                                 onForm?.Invoke(form);
@@ -65,6 +75,11 @@ namespace ArchivExplorer.Tests
         public static T Find<T>(this Control parent, string name) where T : Control
         {
             return (T)parent.Controls.Find(name, true).Single();
+        }
+
+        public static IEnumerable<Control> AllControls(Control parent)
+        {
+            return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(AllControls(c)));
         }
 
         public static void Press(this Control parent, string name)
