@@ -17,6 +17,10 @@ dotnet build ArchivExplorer.slnx -nologo -v q
 # The native stand-ins of the Windows DLLs (stubs/Win32), beside the assemblies that call them.
 cc -shared -fPIC -O2 -o out/libuser32.so stubs/Win32/user32.c -lX11
 cc -shared -fPIC -O2 -o out/libmapi32.so stubs/Win32/mapi32.c
+# explorer.exe on the PATH of start.sh: the Explorer stand-in under a runtime named like Explorer.
+mkdir -p out/shell
+cp "$(command -v mono-sgen)" out/shell/explorer-mono
+install -m 755 stubs/Explorer/explorer.sh out/shell/explorer.exe
 
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"

@@ -8,12 +8,12 @@ mkdir -p "$run/home" "$run/registry"
 # The demo server is copied once, so that the changes of a run stay in the run folder.
 [ -d "$run/server/dwserver" ] || { mkdir -p "$run/server"; cp -r "$here/stubs/DocuWare.Platform.ServerClient/demo/dwserver" "$run/server/"; }
 export HOME="$run/home" MONO_REGISTRY_PATH="$run/registry" MONO_IOMAP=all DW_SERVER_ROOT="$run/server"
-export XDG_CONFIG_HOME="$HOME/.config" MAPI_STANDIN_OUTBOX="$run/outbox"
+export XDG_CONFIG_HOME="$HOME/.config" MAPI_STANDIN_OUTBOX="$run/outbox" PATH="$here/out/shell:$PATH"
 [ -n "$DISPLAY" ] || xvfb="xvfb-run -a"
 prog="$1"; shift || true
 case "$prog" in
   admin) exec $xvfb mono "$here/out/ArchivExplorerAdministrator.exe" "$@" ;;
-  explorer) exec $xvfb mono "$here/out/explorer.exe" "$@" ;;
+  explorer) exec $xvfb "$here/out/shell/explorer.exe" "$@" ;;
   restart) exec $xvfb mono "$here/out/ArchivExplorerRestart.exe" "$@" ;;
   *) echo "usage: bash start.sh admin [file.aec] | explorer [args] | restart [folders]" >&2; exit 2 ;;
 esac

@@ -1,5 +1,5 @@
 // Stand-in for Windows Explorer (see Shell.cs). Without arguments it runs as the shell with a window
-// on the extension's root; with Explorer's arguments (/e,/select,<target> or /n,/e,<folder>) it opens
+// on the extension's root (one shell at a time; out/shell/explorer.exe starts it under an explore… name); with Explorer's arguments (/e,/select,<target> or /n,/e,<folder>) it opens
 // a window on that folder. Commands work the extension from the command line:
 //   list <folder> | menu <folder> [items] | verb <verb> <folder> [items] | open <folder> <item>
 //   copy <folder> <item>... --to <dir> | rootmenu [verb] | properties
@@ -32,6 +32,9 @@ namespace Explorer
                     answers.Enqueue((DialogResult)Enum.Parse(typeof(DialogResult), a, true));
                 options.RemoveRange(answerAt, 2);
             }
+            // Started without arguments it is the shell, of which one runs; it stays even with no extension.
+            if (options.Count == 0 && ShellRunning())
+                return 0;
             Shell shell;
             try
             {
@@ -40,6 +43,8 @@ namespace Explorer
             catch (InvalidOperationException ex)
             {
                 Console.Error.WriteLine(ex.Message);
+                if (options.Count == 0)
+                    Application.Run(new Form { Text = "Explorer" });
                 return 1;
             }
             string joined = string.Join(" ", options);
@@ -148,6 +153,26 @@ namespace Explorer
         }
 
         private static int _messages;
+
+        /// <summary>Whether an older process runs the stand-in as the shell: this program with no arguments.</summary>
+        private static bool ShellRunning()
+        {
+            int self = System.Diagnostics.Process.GetCurrentProcess().Id;
+            foreach (var process in Directory.Exists("/proc") ? Directory.GetDirectories("/proc") : new string[0])
+            {
+                try
+                {
+                    var command = File.ReadAllText(Path.Combine(process, "cmdline")).Split(new[] { '\0' }, StringSplitOptions.RemoveEmptyEntries);
+                    // Of two shells started at once the older one stays, also while its script has not yet become the runtime.
+                    if (int.TryParse(Path.GetFileName(process), out int pid) && pid < self && command.Length == 2 && command[1].EndsWith("explorer.exe"))
+                        return true;
+                }
+                catch (IOException)
+                {
+                }
+            }
+            return false;
+        }
 
         private static string FolderPath(List<string> args, string command) => command == "verb" ? args[2] : args[1];
 

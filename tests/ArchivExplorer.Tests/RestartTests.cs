@@ -1,0 +1,74 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using Xunit;
+
+namespace ArchivExplorer.Tests
+{
+    /// <summary>ArchivExplorerRestart.exe against the Explorer stand-in that build.sh puts on out/shell as explorer.exe.</summary>
+    public class RestartTests
+    {
+        /// <summary>The command lines of the running Explorer stand-ins.</summary>
+        private static List<string> Explorers()
+        {
+            var found = new List<string>();
+            foreach (var process in Directory.GetDirectories("/proc"))
+                try
+                {
+                    var command = File.ReadAllText(Path.Combine(process, "cmdline")).Split(new[] { '\0' }, StringSplitOptions.RemoveEmptyEntries);
+                    if (command.Length > 0 && Path.GetFileName(command[0]) == "explorer-mono")
+                        found.Add(string.Join(" ", command));
+                }
+                catch (IOException)
+                {
+                }
+            return found;
+        }
+
+        private static void WaitFor(Func<bool> condition)
+        {
+            for (var until = DateTime.Now.AddSeconds(10); !condition() && DateTime.Now < until; )
+                Thread.Sleep(100);
+        }
+
+        [Fact]
+        public void RestartEndsTheShellSeesOneAgainAndOpensTheFolders()
+        {
+            string shellFolder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "shell");
+            Environment.SetEnvironmentVariable("PATH", shellFolder + ":" + Environment.GetEnvironmentVariable("PATH"));
+            // The windows that Explorer opens show the registered extension.
+            LogicNP.EZNamespaceExtensions.NSEFolder.RegisterExtension(typeof(Telmevio.ArchiveXplorer.ArchiveXplorerFolder));
+            var shell = Process.Start(new ProcessStartInfo(Path.Combine(shellFolder, "explorer.exe")) { UseShellExecute = false });
+            try
+            {
+                WaitFor(() => Explorers().Count == 1);
+                var main = Assembly.Load("ArchivExplorerRestart").GetType("RestartWindowsExplorer.RestartExplorer").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static);
+                // Started elsewhere than out/, whose explorer.exe is the managed assembly and not the one on the PATH.
+                string folder = Environment.CurrentDirectory;
+                Environment.CurrentDirectory = Path.GetTempPath();
+                main.Invoke(null, new object[] { new[] { "DocuWare/Verträge" } });
+                Environment.CurrentDirectory = folder;
+                Assert.True(shell.HasExited);
+                WaitFor(() => Explorers().Count == 2);
+                Assert.Equal(new[] { "", " /n,/e,DocuWare/Verträge" }, Explorers().Select(c => c.Substring(c.IndexOf("explorer.exe") + 12)).OrderBy(a => a));
+            }
+            finally
+            {
+                LogicNP.EZNamespaceExtensions.NSEFolder.UnregisterExtension(typeof(Telmevio.ArchiveXplorer.ArchiveXplorerFolder));
+                foreach (var process in Process.GetProcesses().Where(p => p.Id != Process.GetCurrentProcess().Id))
+                    try
+                    {
+                        if (File.ReadAllText($"/proc/{process.Id}/cmdline").StartsWith(Path.Combine(shellFolder, "explorer-mono")))
+                            process.Kill();
+                    }
+                    catch (Exception)
+                    {
+                    }
+            }
+        }
+    }
+}
