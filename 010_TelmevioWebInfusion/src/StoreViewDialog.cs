@@ -319,8 +319,8 @@ namespace Telmevio.WebInfusion
                 case DialogResult.Abort:
                     return ResultType.Aborted;
 
-                // Any other DialogResult maps to ResultType.Completed, which is a different value
-                // from the Complete used for OK.
+                // Any other DialogResult maps to ResultType.Completed, the same value as the
+                // Complete used for OK.
                 default:
                     return ResultType.Completed;
             }

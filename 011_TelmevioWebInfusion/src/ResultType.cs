@@ -8,6 +8,11 @@ namespace Telmevio.WebInfusion
         /// <summary>
         /// Has no explicit value, so it is 3.
         /// </summary>
-        Unknown
+        Unknown,
+
+        // The names WebInfusion.exe (StoreViewDialog) returns, with the meaning its caller reads.
+        Complete = Completed,
+        Cancelled = Canceled,
+        Aborted = Error
     }
 }
