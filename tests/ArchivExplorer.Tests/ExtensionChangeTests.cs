@@ -117,6 +117,40 @@ namespace ArchivExplorer.Tests
         }
 
         [Fact]
+        public void WebClientDialogsStoreIntoTheUsersBasketAndOpenTheStoreView()
+        {
+            _settings.SaveSetting("WEBCLIENTDIALOGS", "True", "Config1");
+            _settings.SaveSetting("WEBBASKETNAME", "Web basket", "Config1");
+            LegacySettingsProvider.Configs.Initialize(true, false);
+            // WebInfusion.exe shows the store view until the user closes it; here it is read and ended.
+            string command = null;
+            var helper = System.Threading.Tasks.Task.Run(() =>
+            {
+                for (var until = DateTime.Now.AddSeconds(30); DateTime.Now < until; Thread.Sleep(100))
+                    foreach (var process in Directory.GetDirectories("/proc"))
+                        try
+                        {
+                            var arguments = File.ReadAllText(Path.Combine(process, "cmdline")).Split('\0');
+                            if (arguments.Length > 2 && arguments[1].EndsWith("WebInfusion.exe"))
+                            {
+                                command = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(arguments[2]));
+                                System.Diagnostics.Process.GetProcessById(int.Parse(Path.GetFileName(process))).Kill();
+                                return;
+                            }
+                        }
+                        catch (IOException)
+                        {
+                        }
+            });
+            Run(() => _shell.Drop((NSEFolder)_shell.Resolve(Weber), Shell.FileData(Files().Take(1))));
+            helper.Wait();
+            var stored = Documents().Last();
+            Assert.Equal("a", Value(stored, "DOCNO"));
+            Assert.Contains($"p=SV&fc={Invoices}&sv=a1b2c3d4-3000-4000-8000-000000000011&src=b_{Basket}", command);
+            Assert.EndsWith($" -ids{stored.Attribute("id").Value} -ha\"ArchiveXplorer\" ", command);
+        }
+
+        [Fact]
         public void CabinetWithoutTheStoreRightRefusesTheDrop()
         {
             ArchiveXplorerFolder.Dms.Logout();
