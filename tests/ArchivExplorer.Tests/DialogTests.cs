@@ -32,19 +32,6 @@ namespace ArchivExplorer.Tests
             return new FieldDialog { DmsProxy = _proxy, FileCabinetId = Invoices.ToString(), DialogId = dialogId, IsSearchDialog = search, PresetFieldContent = preset };
         }
 
-        private static FieldControl Field(Form dialog, string name)
-        {
-            return dialog.Find<SplitContainerControl>("fieldsContainerControl").Panel2.Controls.OfType<FieldControl>().Single(f => f.FieldName == name);
-        }
-
-        private static MetadataCollection Values(params string[] pairs)
-        {
-            var values = new MetadataCollection();
-            for (int i = 0; i < pairs.Length; i += 2)
-                values.SetValue(pairs[i], pairs[i + 1], true);
-            return values;
-        }
-
         [Fact]
         public void SearchDialogOffersSelectListsAndCommitsTheFilledFields()
         {
@@ -52,11 +39,11 @@ namespace ArchivExplorer.Tests
             List<string> offered = null;
             UiDriver.Drive(() => dialog.ShowDialog(), form =>
             {
-                Assert.Equal("Müller GmbH", Field(form, "COMPANY").LeftValue);
+                Assert.Equal("Müller GmbH", form.Field("COMPANY").LeftValue);
                 form.Press("btnReset");
-                Assert.Equal("", Field(form, "COMPANY").LeftValue);
-                Field(form, "COMPANY").LeftValue = "Weber AG";
-                var number = Field(form, "DOCNO");
+                Assert.Equal("", form.Field("COMPANY").LeftValue);
+                form.Field("COMPANY").LeftValue = "Weber AG";
+                var number = form.Field("DOCNO");
                 number.IsSelective = true;
                 var list = number.Controls.OfType<MRUEdit>().Single();
                 list.DroppedDown = true;
@@ -82,7 +69,7 @@ namespace ArchivExplorer.Tests
             UiDriver.Drive(() => dialog.ShowDialog(), form =>
             {
                 system = form.Find<SplitContainerControl>("systemfieldsContainerControl").Panel2.Controls.OfType<FieldControl>().Select(f => f.LeftValue).ToList();
-                Field(form, "NOTES").LeftValue = "checked";
+                form.Field("NOTES").LeftValue = "checked";
                 form.Press("btnCommit");
             });
             Assert.Contains("4", system);
@@ -100,8 +87,8 @@ namespace ArchivExplorer.Tests
             dialog.IgnoredFields = new List<string> { "DOCNO" };
             UiDriver.Drive(() => dialog.ShowDialog(), form =>
             {
-                Assert.Throws<InvalidOperationException>(() => Field(form, "DOCNO"));
-                Assert.Equal(("Weber AG", ""), (Field(form, "COMPANY").LeftValue, Field(form, "DOCTYPE").LeftValue));
+                Assert.Throws<InvalidOperationException>(() => form.Field("DOCNO"));
+                Assert.Equal(("Weber AG", ""), (form.Field("COMPANY").LeftValue, form.Field("DOCTYPE").LeftValue));
                 form.Press("btnCommit");
             });
             Assert.Equal("Weber AG", dialog.CommitedFieldContent["COMPANY"].FieldValue);

@@ -5,13 +5,11 @@ using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
 using System.Xml.Linq;
-using DevExpress.XtraEditors;
 using Explorer;
 using LogicNP.EZNamespaceExtensions;
 using Telmevio.ArchiveXplorer;
 using Telmevio.Configuration.Legacy;
 using Telmevio.Docuware;
-using Telmevio.Docuware.Controls;
 using Xunit;
 
 namespace ArchivExplorer.Tests
@@ -52,8 +50,6 @@ namespace ArchivExplorer.Tests
         private XElement Stored(string docNo) => Documents().SingleOrDefault(d => Value(d, "DOCNO") == docNo);
 
         private static string Value(XElement document, string field) => document?.Elements("f").FirstOrDefault(f => (string)f.Attribute("n") == field)?.Value;
-
-        private static FieldControl Field(Form dialog, string name) => dialog.Find<SplitContainerControl>("fieldsContainerControl").Panel2.Controls.OfType<FieldControl>().Single(f => f.FieldName == name);
 
         private void Run(Action action, Action<Form> onForm = null, params DialogResult[] answers) => Host(() => { action(); return 0; }, onForm, answers);
 
@@ -99,7 +95,7 @@ namespace ArchivExplorer.Tests
             StoreDialog();
             var weber = (NSEFolder)Host(() => _shell.Resolve(Weber));
             var files = Files().Take(2).ToArray();
-            Run(() => _shell.Drop(weber, Shell.FileData(files)), InDialog(form => { Field(form, "NOTES").LeftValue = "Ablage"; form.Press("btnCommitAll"); }));
+            Run(() => _shell.Drop(weber, Shell.FileData(files)), InDialog(form => { form.Field("NOTES").LeftValue = "Ablage"; form.Press("btnCommitAll"); }));
             Assert.Equal(new[] { "Ablage", "Ablage" }, new[] { "a", "b" }.Select(n => Value(Stored(n), "NOTES")));
             int count = Documents().Count;
             Run(() => _shell.Drop(weber, Shell.FileData(files)), InDialog(form => form.Press("btnCancel")), DialogResult.Yes);
@@ -111,7 +107,7 @@ namespace ArchivExplorer.Tests
         {
             StoreDialog();
             var weber = (NSEFolder)Host(() => _shell.Resolve(Weber));
-            Run(() => _shell.Drop(weber, Shell.ContentData(Files().Take(2))), InDialog(form => { Field(form, "NOTES").LeftValue = "Anhang"; form.Press("btnCommitAll"); }));
+            Run(() => _shell.Drop(weber, Shell.ContentData(Files().Take(2))), InDialog(form => { form.Field("NOTES").LeftValue = "Anhang"; form.Press("btnCommitAll"); }));
             Assert.Equal(new[] { "Anhang", "Anhang" }, new[] { "a", "b" }.Select(n => Value(Stored(n), "NOTES")));
             Assert.Equal("Weber AG", Value(Stored("b"), "COMPANY"));
         }
@@ -206,20 +202,20 @@ namespace ArchivExplorer.Tests
         {
             var folder = (NSEFolder)Host(() => _shell.Resolve(Invoice));
             string preset = null;
-            Run(() => _shell.Execute(folder, Items(Invoice, "RE-1006.pdf"), "actionEditIndex"), InDialog(form => { preset = Field(form, "DOCNO").LeftValue; Field(form, "NOTES").LeftValue = "eins"; form.Press("btnCommit"); }));
+            Run(() => _shell.Execute(folder, Items(Invoice, "RE-1006.pdf"), "actionEditIndex"), InDialog(form => { preset = form.Field("DOCNO").LeftValue; form.Field("NOTES").LeftValue = "eins"; form.Press("btnCommit"); }));
             Assert.Equal(("RE-1006", "eins"), (preset, Value(Stored("RE-1006"), "NOTES")));
             // Several documents: only the values they share are preset.
             string company = null, amount = null;
             Run(() => _shell.Execute(folder, Items(Invoice, "RE-1006.pdf", "RE-1018.tif"), "actionEditIndex"), InDialog(form =>
             {
-                (company, amount) = (Field(form, "COMPANY").LeftValue, Field(form, "AMOUNT").LeftValue);
-                Field(form, "NOTES").LeftValue = "zwei";
+                (company, amount) = (form.Field("COMPANY").LeftValue, form.Field("AMOUNT").LeftValue);
+                form.Field("NOTES").LeftValue = "zwei";
                 form.Press("btnCommit");
             }));
             Assert.Equal(("Weber AG", ""), (company, amount));
             Assert.Equal(new[] { "zwei", "zwei" }, new[] { "RE-1006", "RE-1018" }.Select(n => Value(Stored(n), "NOTES")));
             Run(() => _shell.Execute((NSEFolder)_shell.Resolve(Weber + @"\Rechnung"), Items(Weber + @"\Rechnung", "7"), "actionEditIndex"),
-                InDialog(form => { Field(form, "NOTES").LeftValue = "alle"; form.Press("btnCommit"); }), DialogResult.Yes);
+                InDialog(form => { form.Field("NOTES").LeftValue = "alle"; form.Press("btnCommit"); }), DialogResult.Yes);
             Assert.All(Documents().Where(d => Value(d, "DOCNO").StartsWith("RE-") && Value(d, "COMPANY") == "Weber AG" && Value(d, "DOCTYPE") == "Rechnung" && Value(d, "RATE") == "7"), d => Assert.Equal("alle", Value(d, "NOTES")));
         }
 

@@ -3,24 +3,17 @@ using System.Collections.Generic;
 using System.Linq;
 using Telmevio.Docuware;
 using Xunit;
+using static ArchivExplorer.Tests.TestServer;
 
 namespace ArchivExplorer.Tests
 {
     /// <summary>The rules of the model that listing, storing and versioning rest on.</summary>
     public class ModelRulesTests
     {
-        private static MetadataCollection Collection(params string[] pairs)
-        {
-            var collection = new MetadataCollection();
-            for (int i = 0; i < pairs.Length; i += 2)
-                collection.SetValue(pairs[i], pairs[i + 1], true);
-            return collection;
-        }
-
         [Fact]
         public void MetadataCollectionRules()
         {
-            var c = Collection("Company", "A", "TYPE", "EMPTY()", "NOTE", " ");
+            var c = Values("Company", "A", "TYPE", "EMPTY()", "NOTE", " ");
             c.SetValue("company", "B", false);
             c.SetValue("MISSING", "x", false);
             Assert.Equal("B", c["COMPANY"].FieldValue);
@@ -31,10 +24,10 @@ namespace ArchivExplorer.Tests
             c.ClearEntriesContains("EMPTY()");
             c.ClearEmptyEntries();
             Assert.Equal(new[] { "Company" }, c.Select(m => m.FieldName));
-            var target = Collection("COMPANY", "", "YEAR", "");
-            target.Merge(Collection("COMPANY", "X", "OTHER", "Y"), false);
+            var target = Values("COMPANY", "", "YEAR", "");
+            target.Merge(Values("COMPANY", "X", "OTHER", "Y"), false);
             Assert.Equal(new[] { "COMPANY=X", "YEAR=" }, target.Select(m => m.FieldName + "=" + m.FieldValue));
-            var common = MetadataCollection.GetIntersectingCollection(new List<MetadataCollection> { Collection("A", "1", "B", "2"), Collection("A", "1", "B", "3") });
+            var common = MetadataCollection.GetIntersectingCollection(new List<MetadataCollection> { Values("A", "1", "B", "2"), Values("A", "1", "B", "3") });
             Assert.Equal(new[] { "A" }, common.Select(m => m.FieldName));
         }
 
@@ -48,7 +41,7 @@ namespace ArchivExplorer.Tests
                 ModificationDate = new DateTime(2026, 5, 1, 12, 0, 0, DateTimeKind.Utc),
                 StoreUser = "admin",
                 Version = new DocumentVersion(2, 1, "c"),
-                MetadataList = Collection("DOCNO", "A|B"),
+                MetadataList = Values("DOCNO", "A|B"),
             };
             string data = document.GetDataString();
             Assert.EndsWith("|", data);

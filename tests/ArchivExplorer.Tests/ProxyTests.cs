@@ -41,14 +41,6 @@ namespace ArchivExplorer.Tests
             return path;
         }
 
-        private static MetadataCollection Criteria(params string[] pairs)
-        {
-            var criteria = new MetadataCollection();
-            for (int i = 0; i < pairs.Length; i += 2)
-                criteria.SetValue(pairs[i], pairs[i + 1], true);
-            return criteria;
-        }
-
         [Fact]
         public void LoginTakesTheProfilesAccountAndRefusesAWrongPassword()
         {
@@ -64,12 +56,12 @@ namespace ArchivExplorer.Tests
         {
             var dialog = new Guid("a1b2c3d4-1000-4000-8000-000000000011");
             Assert.Equal(new[] { "Fischer KG", "Müller GmbH", "Schmidt & Co", "Weber AG" }, _proxy.GetSelectList(Invoices, dialog, "COMPANY", null, true));
-            Assert.Equal(new[] { "Angebot", "Lieferschein", "Rechnung" }, _proxy.GetSelectList(Invoices, dialog, "DOCTYPE", Criteria("COMPANY", "Weber AG"), true));
+            Assert.Equal(new[] { "Angebot", "Lieferschein", "Rechnung" }, _proxy.GetSelectList(Invoices, dialog, "DOCTYPE", Values("COMPANY", "Weber AG"), true));
             // A folder lists what lies exactly there: quoted values, deeper levels EMPTY().
-            var documents = _proxy.SearchFileCabinetFast(Invoices, Criteria("COMPANY", "\"Schmidt & Co\"", "DOCTYPE", "\"Lieferschein\""), SearchMode.ssmExact, "EXT", true, 0, false);
+            var documents = _proxy.SearchFileCabinetFast(Invoices, Values("COMPANY", "\"Schmidt & Co\"", "DOCTYPE", "\"Lieferschein\""), SearchMode.ssmExact, "EXT", true, 0, false);
             Assert.Equal(new[] { 1, 13, 25 }, documents.Select(d => d.DocumentId));
-            Assert.Equal(2, _proxy.SearchFileCabinetFast(Invoices, Guid.Empty, Criteria("COMPANY", "Schmidt*"), SearchMode.ssmExact, null, true, 2, false).Count);
-            Assert.Empty(_proxy.SearchFileCabinetFast(Invoices, Criteria("COMPANY", "\"Schmidt\\*\""), SearchMode.ssmExact, null, true, 0, false));
+            Assert.Equal(2, _proxy.SearchFileCabinetFast(Invoices, Guid.Empty, Values("COMPANY", "Schmidt*"), SearchMode.ssmExact, null, true, 2, false).Count);
+            Assert.Empty(_proxy.SearchFileCabinetFast(Invoices, Values("COMPANY", "\"Schmidt\\*\""), SearchMode.ssmExact, null, true, 0, false));
         }
 
         [Fact]
@@ -92,12 +84,12 @@ namespace ArchivExplorer.Tests
             index.SetValue("COMPANY", "Neu AG", false);
             index.SetValue("DOCNO", "NEW-1", false);
             int id = _proxy.StoreDocument(Invoices, new Document { Files = new List<string> { LocalFile("new.txt", "new text") }, MetadataList = index });
-            _proxy.StoreDbRecord(Invoices, Criteria("COMPANY", "Leer GmbH"));
-            var found = _proxy.SearchFileCabinetFast(Invoices, Criteria("COMPANY", "\"Neu AG\""), SearchMode.ssmExact, null, true, 0, false).Single();
+            _proxy.StoreDbRecord(Invoices, Values("COMPANY", "Leer GmbH"));
+            var found = _proxy.SearchFileCabinetFast(Invoices, Values("COMPANY", "\"Neu AG\""), SearchMode.ssmExact, null, true, 0, false).Single();
             Assert.Equal((id, "txt"), (found.DocumentId, found.VirtualExtension));
-            Assert.True(_proxy.SearchFileCabinetFast(Invoices, Criteria("COMPANY", "Leer GmbH"), SearchMode.ssmExact, null, true, 0, false).Single().NoDocument);
+            Assert.True(_proxy.SearchFileCabinetFast(Invoices, Values("COMPANY", "Leer GmbH"), SearchMode.ssmExact, null, true, 0, false).Single().NoDocument);
             // With a dialog only its fields are written; an empty value clears a field.
-            _proxy.ModifyDocumentMetadata(Invoices, id, Criteria("COMPANY", "Neu GmbH", "DOCNO", "", "NOTES", "not in the dialog"), "a1b2c3d4-1001-4000-8000-000000000011");
+            _proxy.ModifyDocumentMetadata(Invoices, id, Values("COMPANY", "Neu GmbH", "DOCNO", "", "NOTES", "not in the dialog"), "a1b2c3d4-1001-4000-8000-000000000011");
             var changed = _proxy.GetDocumentFromFileCabinet(Invoices, id).MetadataList;
             Assert.Equal(("Neu GmbH", "", ""), (changed["COMPANY"].FieldValue, changed["DOCNO"].FieldValue, changed["NOTES"].FieldValue));
             _proxy.DeleteDocument(Invoices, id);
@@ -137,9 +129,9 @@ namespace ArchivExplorer.Tests
             Assert.Empty(demo.GetRights(Contracts, 0));
             _proxy.LockDocument(Invoices, 3);
             Assert.Equal(new[] { Rights.DWRIGHT_STOREDOCUMENT }, demo.GetRights(Invoices, 3).ToArray());
-            Assert.Throws<WebException>(() => demo.ModifyDocumentMetadata(Invoices, 3, Criteria("NOTES", "x"), null));
+            Assert.Throws<WebException>(() => demo.ModifyDocumentMetadata(Invoices, 3, Values("NOTES", "x"), null));
             _proxy.UnlockDocument(Invoices, 3);
-            demo.ModifyDocumentMetadata(Invoices, 3, Criteria("NOTES", "x"), null);
+            demo.ModifyDocumentMetadata(Invoices, 3, Values("NOTES", "x"), null);
             Assert.False(demo.HasRight(Rights.DWRIGHT_STOREDOCUMENT, Contracts, 0));
         }
 
@@ -149,7 +141,7 @@ namespace ArchivExplorer.Tests
             var basket = _proxy.GetWebBaskets(false).Single();
             Assert.Equal(("Web basket", Basket), (basket.Name, basket.Guid));
             Assert.DoesNotContain(Basket, _proxy.GetFileCabinets(false).Select(c => c.Guid));
-            var document = new Document { Files = new List<string> { LocalFile("scan.txt", "scan") }, MetadataList = Criteria("COMPANY", "Weber AG", "NOTES", "not in the basket") };
+            var document = new Document { Files = new List<string> { LocalFile("scan.txt", "scan") }, MetadataList = Values("COMPANY", "Weber AG", "NOTES", "not in the basket") };
             Assert.True(_proxy.WebBasketStoreDocument(Basket, document) > 0);
             Assert.Equal("http://dwserver/DocuWare/Platform", _proxy.GetPlatformUrl());
             _proxy.DocuwareServer = "https://dwserver:8443/x";

@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using Telmevio.Common;
 using Telmevio.Configuration.Legacy;
+using Telmevio.Docuware;
 
 namespace ArchivExplorer.Tests
 {
@@ -56,6 +57,15 @@ namespace ArchivExplorer.Tests
             s.SaveSetting("DIALOGID", "b1b2c3d4-1000-4000-8000-000000000012", "Config2");
             s.SaveSetting("DIALOGIDI", "b1b2c3d4-2000-4000-8000-000000000012", "Config2");
             return s;
+        }
+
+        /// <summary>Index values from name/value pairs.</summary>
+        public static MetadataCollection Values(params string[] pairs)
+        {
+            var values = new MetadataCollection();
+            for (int i = 0; i < pairs.Length; i += 2)
+                values.SetValue(pairs[i], pairs[i + 1], true);
+            return values;
         }
 
         public virtual void Dispose()

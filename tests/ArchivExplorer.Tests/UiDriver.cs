@@ -4,6 +4,8 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
+using DevExpress.XtraEditors;
+using Telmevio.Docuware.Controls;
 
 namespace ArchivExplorer.Tests
 {
@@ -80,6 +82,12 @@ namespace ArchivExplorer.Tests
         public static IEnumerable<Control> AllControls(Control parent)
         {
             return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(AllControls(c)));
+        }
+
+        /// <summary>The field dialog's control for the field.</summary>
+        public static FieldControl Field(this Form dialog, string name)
+        {
+            return dialog.Find<SplitContainerControl>("fieldsContainerControl").Panel2.Controls.OfType<FieldControl>().Single(f => f.FieldName == name);
         }
 
         public static void Press(this Control parent, string name)
