@@ -123,20 +123,12 @@ namespace ArchivExplorer.Tests
             var helper = System.Threading.Tasks.Task.Run(() =>
             {
                 for (var until = DateTime.Now.AddSeconds(30); DateTime.Now < until; Thread.Sleep(100))
-                    foreach (var process in Directory.GetDirectories("/proc"))
-                        try
-                        {
-                            var arguments = File.ReadAllText(Path.Combine(process, "cmdline")).Split('\0');
-                            if (arguments.Length > 2 && arguments[1].EndsWith("WebInfusion.exe"))
-                            {
-                                command = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(arguments[2]));
-                                System.Diagnostics.Process.GetProcessById(int.Parse(Path.GetFileName(process))).Kill();
-                                return;
-                            }
-                        }
-                        catch (IOException)
-                        {
-                        }
+                    foreach (var process in Processes().Where(p => p.Value.Length > 2 && p.Value[1].EndsWith("WebInfusion.exe")))
+                    {
+                        command = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(process.Value[2]));
+                        System.Diagnostics.Process.GetProcessById(process.Key).Kill();
+                        return;
+                    }
             });
             Run(() => _shell.Drop((NSEFolder)_shell.Resolve(Weber), Shell.FileData(Files().Take(1))));
             helper.Wait();

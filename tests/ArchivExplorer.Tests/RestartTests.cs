@@ -15,18 +15,7 @@ namespace ArchivExplorer.Tests
         /// <summary>The command lines of the running Explorer stand-ins.</summary>
         private static List<string> Explorers()
         {
-            var found = new List<string>();
-            foreach (var process in Directory.GetDirectories("/proc"))
-                try
-                {
-                    var command = File.ReadAllText(Path.Combine(process, "cmdline")).Split(new[] { '\0' }, StringSplitOptions.RemoveEmptyEntries);
-                    if (command.Length > 0 && Path.GetFileName(command[0]) == "explorer-mono")
-                        found.Add(string.Join(" ", command));
-                }
-                catch (IOException)
-                {
-                }
-            return found;
+            return TestServer.Processes().Values.Where(c => c.Length > 0 && Path.GetFileName(c[0]) == "explorer-mono").Select(c => string.Join(" ", c)).ToList();
         }
 
         private static void WaitFor(Func<bool> condition)
@@ -59,11 +48,10 @@ namespace ArchivExplorer.Tests
             finally
             {
                 LogicNP.EZNamespaceExtensions.NSEFolder.UnregisterExtension(typeof(Telmevio.ArchiveXplorer.ArchiveXplorerFolder));
-                foreach (var process in Process.GetProcesses().Where(p => p.Id != Process.GetCurrentProcess().Id))
+                foreach (var process in TestServer.Processes().Where(p => p.Value.Length > 0 && p.Value[0].StartsWith(Path.Combine(shellFolder, "explorer-mono"))))
                     try
                     {
-                        if (File.ReadAllText($"/proc/{process.Id}/cmdline").StartsWith(Path.Combine(shellFolder, "explorer-mono")))
-                            process.Kill();
+                        Process.GetProcessById(process.Key).Kill();
                     }
                     catch (Exception)
                     {

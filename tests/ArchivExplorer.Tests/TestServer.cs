@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using Telmevio.Common;
 using Telmevio.Configuration.Legacy;
@@ -66,6 +67,22 @@ namespace ArchivExplorer.Tests
             for (int i = 0; i < pairs.Length; i += 2)
                 values.SetValue(pairs[i], pairs[i + 1], true);
             return values;
+        }
+
+        /// <summary>The running processes and their command lines, read from /proc.</summary>
+        public static Dictionary<int, string[]> Processes()
+        {
+            var found = new Dictionary<int, string[]>();
+            foreach (var process in Directory.GetDirectories("/proc"))
+                try
+                {
+                    if (int.TryParse(Path.GetFileName(process), out int id))
+                        found[id] = File.ReadAllText(Path.Combine(process, "cmdline")).Split(new[] { '\0' }, StringSplitOptions.RemoveEmptyEntries);
+                }
+                catch (IOException)
+                {
+                }
+            return found;
         }
 
         public virtual void Dispose()
