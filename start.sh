@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts one of the programs against the demo server, with its own HOME and Mono registry under run/.
-#   bash start.sh admin [file.aec] | explorer [args] | restart [folders]
+#   bash start.sh admin [file.aec] | explorer [args] | observer | restart [folders]
 set -e
 here=$(cd "$(dirname "$0")" && pwd)
 run="${RUN_DIR:-$here/run}"
@@ -14,6 +14,7 @@ prog="$1"; shift || true
 case "$prog" in
   admin) exec $xvfb mono "$here/out/ArchivExplorerAdministrator.exe" "$@" ;;
   explorer) exec $xvfb "$here/out/shell/explorer.exe" "$@" ;;
+  observer) exec $xvfb mono "$here/out/ArchiveXplorerObserver.exe" ;;
   restart) exec $xvfb mono "$here/out/ArchivExplorerRestart.exe" "$@" ;;
-  *) echo "usage: bash start.sh admin [file.aec] | explorer [args] | restart [folders]" >&2; exit 2 ;;
+  *) echo "usage: bash start.sh admin [file.aec] | explorer [args] | observer | restart [folders]" >&2; exit 2 ;;
 esac

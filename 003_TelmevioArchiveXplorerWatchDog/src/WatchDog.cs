@@ -277,9 +277,10 @@ namespace Telmevio.ArchiveXplorer.WatchDog
     }
 
     /// <summary>
-    /// The named mutex is system-wide, so isNewProcessInstance is true only when no other process
-    /// holds a mutex of that name; only then is the observer executable started next to this
-    /// assembly.
+    /// On Windows the named mutex is system-wide, so isNewProcessInstance is true only when no other
+    /// process holds a mutex of that name; Mono shares no named mutex between processes, so the
+    /// observer's id file is checked as well. Only then is the observer executable started next to
+    /// this assembly.
     /// </summary>
     public void KeepWatchDogObserverAlive ()
     {
@@ -293,13 +294,36 @@ namespace Telmevio.ArchiveXplorer.WatchDog
         // another process keeps its own handle open.
         using (var mutex = new Mutex(false , "{64FAC2F0-9D63-4b05-95E1-2D378C24AB62}" , out isNewProcessInstance))
         {
-          if (isNewProcessInstance)
+          if (isNewProcessInstance && !IsObserverRunning())
             Process.Start( Path.Combine( executingAssemblyPath , "ArchiveXplorerObserver.exe" ) );
         }
       }
       catch (Exception ex)
       {
         _Log.ErrorFormat("Failed to start the Observer: {0}" , ex.Message);
+      }
+    }
+
+    /// <summary>The file in which the running observer leaves its process id.</summary>
+    public static string ObserverIdFile
+    {
+      get { return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".ArchiveXplorerObserver.pid"); }
+    }
+
+    /// <summary>
+    /// True when the process named in the id file runs and started before the file was written,
+    /// so that a later process with a reused id does not count.
+    /// </summary>
+    public static bool IsObserverRunning()
+    {
+      try
+      {
+        var process = Process.GetProcessById(File.ReadAllText(ObserverIdFile).ToInt());
+        return !process.HasExited && process.StartTime <= File.GetLastWriteTime(ObserverIdFile);
+      }
+      catch (Exception)
+      {
+        return false;
       }
     }
 
@@ -388,8 +412,10 @@ namespace Telmevio.ArchiveXplorer.WatchDog
         id = StringHelper.GetRandomString(10);
 
       // GetBasePath has no trailing separator, so this yields a sibling folder "...\AXFS" + "SYNC"
-      // rather than a subfolder; the watcher thread builds the same path.
+      // rather than a subfolder; the watcher thread builds the same path. The folder is created
+      // here too, since an observer that has just been started may not have created it yet.
       var axsyncFileName = Path.Combine(GetBasePath() + "SYNC", string.Format("{0}.axsync", id));
+      Directory.CreateDirectory(GetBasePath() + "SYNC");
       File.WriteAllText(axsyncFileName, fullpath);
 
     }
@@ -1003,7 +1029,7 @@ namespace Telmevio.ArchiveXplorer.WatchDog
       // the current Windows user name.
       _fixedBasePath = _fixedBasePath.Replace("%username%", Environment.UserName);
 
-      return Path.Combine(_fixedBasePath, "ArchiveXplorer\\AXFS" );
+      return Path.Combine(_fixedBasePath, "ArchiveXplorer", "AXFS" );
     }
 
     private Stream OpenSyncFile(string syncFile)

@@ -4,6 +4,8 @@ using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Text;
 
 namespace Telmevio.Common
 {
@@ -44,7 +46,7 @@ namespace Telmevio.Common
             return !string.IsNullOrWhiteSpace(name) && name.IndexOfAny(Path.GetInvalidFileNameChars()) < 0 && name.IndexOfAny(WindowsInvalidFileNameChars) < 0;
         }
 
-        /// <summary>True when the file exists and cannot be opened exclusively.</summary>
+        /// <summary>True when the file exists and cannot be opened exclusively, or another process holds it open.</summary>
         public static bool IsFileInUse(string path)
         {
             if (!File.Exists(path))
@@ -52,7 +54,9 @@ namespace Telmevio.Common
             try
             {
                 using (File.Open(path, FileMode.Open, FileAccess.ReadWrite, FileShare.None))
-                    return false;
+                {
+                }
+                return IsOpenInAnotherProcess(path);
             }
             catch (IOException)
             {
@@ -63,6 +67,36 @@ namespace Telmevio.Common
                 return true;
             }
         }
+
+        /// <summary>
+        /// Mono shares no file locks between processes; on Linux every process's open files are
+        /// links in /proc/[id]/fd.
+        /// </summary>
+        private static bool IsOpenInAnotherProcess(string path)
+        {
+            if (!Directory.Exists("/proc/self/fd"))
+                return false;
+            string fullPath = Path.GetFullPath(path.Replace('\\', '/'));
+            var target = new byte[4096];
+            foreach (var process in Directory.GetDirectories("/proc"))
+                try
+                {
+                    foreach (var handle in Directory.GetFiles(Path.Combine(process, "fd")))
+                    {
+                        int length = readlink(handle, target, target.Length);
+                        if (length > 0 && Encoding.UTF8.GetString(target, 0, length) == fullPath)
+                            return true;
+                    }
+                }
+                catch (Exception)
+                {
+                    // A process that ended or is not ours to read.
+                }
+            return false;
+        }
+
+        [DllImport("libc", SetLastError = true)]
+        private static extern int readlink(string path, byte[] buffer, int size);
 
         public static string GetUniqueTemporaryDirectory(bool create)
         {

@@ -512,7 +512,12 @@ namespace DocuWare.Platform.ServerClient
 
         public void DeleteLockRelation()
         {
-            Change(Right.Edit, (root, document) => document.SetAttributeValue("lockedBy", null));
+            Change(Right.Edit, (root, document) =>
+            {
+                if (document.Attribute("lockedBy") == null)
+                    throw new WebException($"Not found: document {Id} holds no lock.", WebExceptionStatus.ProtocolError);
+                document.SetAttributeValue("lockedBy", null);
+            });
         }
 
         public void PostToCheckoutDocumentRelation()

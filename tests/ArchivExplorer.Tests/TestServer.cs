@@ -26,6 +26,8 @@ namespace ArchivExplorer.Tests
                 File.Copy(file, target);
             }
             Environment.SetEnvironmentVariable("DW_SERVER_ROOT", Root);
+            // The tests stand for the observer, so that the extension starts no ArchiveXplorerObserver.exe.
+            File.WriteAllText(Telmevio.ArchiveXplorer.WatchDog.WatchDog.ObserverIdFile, System.Diagnostics.Process.GetCurrentProcess().Id.ToString());
             if (File.Exists(ConfigFile))
                 File.Delete(ConfigFile);
         }
