@@ -56,7 +56,7 @@ namespace Telmevio.Common
                 using (File.Open(path, FileMode.Open, FileAccess.ReadWrite, FileShare.None))
                 {
                 }
-                return IsOpenInAnotherProcess(path);
+                return IsOpenInAnyProcess(path);
             }
             catch (IOException)
             {
@@ -70,15 +70,15 @@ namespace Telmevio.Common
 
         /// <summary>
         /// Mono shares no file locks between processes; on Linux every process's open files are
-        /// links in /proc/[id]/fd.
+        /// links in /proc/[id]/fd. As with an exclusive open on Windows, a handle of this process counts too.
         /// </summary>
-        private static bool IsOpenInAnotherProcess(string path)
+        private static bool IsOpenInAnyProcess(string path)
         {
             if (!Directory.Exists("/proc/self/fd"))
                 return false;
             string fullPath = Path.GetFullPath(path.Replace('\\', '/'));
             var target = new byte[4096];
-            foreach (var process in Directory.GetDirectories("/proc"))
+            foreach (var process in Directory.GetDirectories("/proc").Where(p => Path.GetFileName(p).All(char.IsDigit)))
                 try
                 {
                     foreach (var handle in Directory.GetFiles(Path.Combine(process, "fd")))

@@ -4,7 +4,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Threading;
 using Xunit;
 
 namespace ArchivExplorer.Tests
@@ -18,12 +17,6 @@ namespace ArchivExplorer.Tests
             return TestServer.Processes().Values.Where(c => c.Length > 0 && Path.GetFileName(c[0]) == "explorer-mono").Select(c => string.Join(" ", c)).ToList();
         }
 
-        private static void WaitFor(Func<bool> condition)
-        {
-            for (var until = DateTime.Now.AddSeconds(10); !condition() && DateTime.Now < until; )
-                Thread.Sleep(100);
-        }
-
         [Fact]
         public void RestartEndsTheShellSeesOneAgainAndOpensTheFolders()
         {
@@ -34,7 +27,7 @@ namespace ArchivExplorer.Tests
             var shell = Process.Start(new ProcessStartInfo(Path.Combine(shellFolder, "explorer.exe")) { UseShellExecute = false });
             try
             {
-                WaitFor(() => Explorers().Count == 1);
+                TestServer.Until(() => Explorers().Count == 1, 10);
                 var main = Assembly.Load("ArchivExplorerRestart").GetType("RestartWindowsExplorer.RestartExplorer").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static);
                 // Started elsewhere than out/, whose explorer.exe is the managed assembly and not the one on the PATH.
                 string folder = Environment.CurrentDirectory;
@@ -42,7 +35,7 @@ namespace ArchivExplorer.Tests
                 main.Invoke(null, new object[] { new[] { "DocuWare/Verträge" } });
                 Environment.CurrentDirectory = folder;
                 Assert.True(shell.HasExited);
-                WaitFor(() => Explorers().Count == 2);
+                TestServer.Until(() => Explorers().Count == 2, 10);
                 Assert.Equal(new[] { "", " /n,/e,DocuWare/Verträge" }, Explorers().Select(c => c.Substring(c.IndexOf("explorer.exe") + 12)).OrderBy(a => a));
             }
             finally

@@ -87,6 +87,21 @@ namespace ArchivExplorer.Tests
             return found;
         }
 
+        /// <summary>Waits until the condition holds (a failing check, such as a file being written, counts as not yet), and asserts it.</summary>
+        public static void Until(Func<bool> condition, int seconds = 20)
+        {
+            for (var until = DateTime.Now.AddSeconds(seconds); DateTime.Now < until; System.Threading.Thread.Sleep(100))
+                try
+                {
+                    if (condition())
+                        return;
+                }
+                catch (Exception)
+                {
+                }
+            Xunit.Assert.True(condition());
+        }
+
         public virtual void Dispose()
         {
             Directory.Delete(Root, true);

@@ -64,21 +64,6 @@ namespace ArchivExplorer.Tests
             Thread.Sleep(300);
         }
 
-        private static void Until(Func<bool> condition, int seconds = 20)
-        {
-            for (var until = DateTime.Now.AddSeconds(seconds); DateTime.Now < until; Thread.Sleep(100))
-                try
-                {
-                    if (condition())
-                        return;
-                }
-                catch (Exception)
-                {
-                    // The server's file is being written.
-                }
-            Assert.True(condition());
-        }
-
         private XElement Document(Guid cabinet, int docId) =>
             XDocument.Load(Path.Combine(Root, "dwserver", "server.xml")).Descendants("cabinet").Single(c => (string)c.Attribute("id") == cabinet.ToString())
                 .Elements("document").Single(d => (int)d.Attribute("id") == docId);
