@@ -57,6 +57,13 @@ namespace ArchivExplorer.Tests
             return file;
         }
 
+        /// <summary>Writes the sync file as the extension does, and waits until the marker watcher has taken the file.</summary>
+        private void Watch(string file, Guid cabinet, int docId)
+        {
+            _observer.CreateSyncFile(file, cabinet, null, docId);
+            Until(() => File.Exists(Path.Combine(_base, "ArchiveXplorer", "AXFSSYNC", docId + ".axsyncr")));
+        }
+
         /// <summary>Another program that holds the file open.</summary>
         private void Edit(string file)
         {
@@ -113,8 +120,7 @@ namespace ArchivExplorer.Tests
         {
             Create(false).Start();
             string file = Download("Verträge", 2, "VE-1002.txt", "Vertrag");
-            _observer.CreateSyncFile(file, Contracts, null, 2);
-            Thread.Sleep(1000);
+            Watch(file, Contracts, 2);
             string answer = "OK";
             int asked = 0;
             Action<Form> dialog = form =>
@@ -167,11 +173,10 @@ namespace ArchivExplorer.Tests
                 File.SetLastWriteTime(file, DateTime.Now.AddHours(-1));
             Edit(oldInUse);
 
-            // The task wakes once a minute.
-            Until(() => !File.Exists(edited) && !File.Exists(empty), 80);
+            // The task wakes once a minute; the files go one after the other.
+            Until(() => !new[] { edited, edited + ".sync", old, old + ".sync", empty }.Any(File.Exists), 80);
             Assert.Null(Document(Invoices, 3).Attribute("lockedBy"));
-            Assert.Equal(new[] { false, false, false, true, true },
-                new[] { edited + ".sync", old, old + ".sync", oldInUse, young }.Select(File.Exists));
+            Assert.True(File.Exists(oldInUse) && File.Exists(young));
         }
 
         [Fact]
@@ -179,8 +184,7 @@ namespace ArchivExplorer.Tests
         {
             Create(false).Start();
             string file = Download("Rechnungen", 999, "RE-9999.pdf", "downloaded");
-            _observer.CreateSyncFile(file, Invoices, null, 999);
-            Thread.Sleep(1000);
+            Watch(file, Invoices, 999);
             File.WriteAllText(file, "changed");
             Until(() => _notes.Count == 1);
             Assert.Equal(NotificationIcon.Error, _notes[0].Icon);
@@ -222,8 +226,7 @@ namespace ArchivExplorer.Tests
                 watcher.Changed += record;
                 watcher.Deleted += record;
                 watcher.EnableRaisingEvents = true;
-                Until(() => events.Count == 1);
-                Assert.Equal(new[] { "3.axsyncr" }, Directory.GetFiles(folder).Select(Path.GetFileName));
+                Until(() => events.Count == 1 && Directory.GetFiles(folder).Select(Path.GetFileName).SequenceEqual(new[] { "3.axsyncr" }));
                 File.AppendAllText(document, " and changed");
                 Until(() => events.Count == 2);
                 File.Delete(document);
