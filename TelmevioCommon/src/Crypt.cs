@@ -1,22 +1,29 @@
 using System;
+using System.Security.Cryptography;
 using System.Text;
 
 namespace Telmevio.Common
 {
     /// <summary>
     /// Reversible scrambling of passwords kept in the settings file. The admin tool writes with it
-    /// (as mCrypt) and the extension reads with it, so both sides must stay byte for byte the same:
-    /// UTF-8 text, XOR with a fixed key, Base64. Deterministic, and "" stays "".
+    /// (as mCrypt) and the extension reads with it, so both sides must keep to the same format:
+    /// random salt, then UTF-8 text, XOR with a fixed key, Base64. Each call gives another text; "" stays "".
     /// </summary>
     public static class Crypt
     {
         private static readonly byte[] Key = Encoding.ASCII.GetBytes("Telmevio.ArchivExplorer");
+        private const int SaltLength = 8;
 
         public static string QuickEncrypt(string text)
         {
             if (string.IsNullOrEmpty(text))
                 return string.Empty;
-            return Convert.ToBase64String(Scramble(Encoding.UTF8.GetBytes(text)));
+            byte[] plain = Encoding.UTF8.GetBytes(text);
+            byte[] data = new byte[SaltLength + plain.Length];
+            using (var random = RandomNumberGenerator.Create())
+                random.GetBytes(data, 0, SaltLength);
+            Buffer.BlockCopy(plain, 0, data, SaltLength, plain.Length);
+            return Convert.ToBase64String(Scramble(data));
         }
 
         /// <summary>Gives "" for "" and for text that was not made by QuickEncrypt.</summary>
@@ -26,7 +33,8 @@ namespace Telmevio.Common
                 return string.Empty;
             try
             {
-                return Encoding.UTF8.GetString(Scramble(Convert.FromBase64String(text)));
+                byte[] data = Scramble(Convert.FromBase64String(text));
+                return data.Length <= SaltLength ? string.Empty : Encoding.UTF8.GetString(data, SaltLength, data.Length - SaltLength);
             }
             catch (FormatException)
             {

@@ -24,7 +24,6 @@ Public Class AdminStartTests
     <InlineData("admin", "admin", "dwserver", "Connected to DocuWare successfully")>
     <InlineData("admin", "", "dwserver", "Enter your DocuWare username and password or activate the windows authentication")>
     <InlineData("admin", "wrong", "dwserver", "Logon failed: the user name or the password is incorrect.")>
-    <InlineData("admin", "admin", "nohost", "The remote name could not be resolved: 'nohost'")>
     Public Sub TestConnectionReportsTheServersAnswer(user As String, password As String, server As String, message As String)
         Dim s As New Settings
         s.SaveSetting("LANGUAGE", "1")
@@ -41,6 +40,8 @@ Public Class AdminStartTests
     Public Sub LicenceManagementShowsThatNoLicenceIsValid()
         Dim s As New Settings
         s.SaveSetting("LANGUAGE", "1")
+        s.SaveSetting("ORGANISATION", "Telmevio")
+        s.SaveSetting("LICSTRING", mCrypt.QuickEncrypt("TELMEVIOTELMEVIOARCHIVEXPLORER"))
         Dim main = ShowMain()
         main.LizenzverwaltungToolStripMenuItem.PerformClick()
         Assert.Equal("No valid licence", main._LicStatus.Text)

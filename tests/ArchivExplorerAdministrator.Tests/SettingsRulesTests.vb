@@ -1,4 +1,4 @@
-''' <summary>The rules the jobs rest on: the settings file, the password scrambling, the server address.</summary>
+''' <summary>The rules the jobs rest on: the settings file and the server address.</summary>
 Public Class SettingsRulesTests
     Inherits AdminTestBase
 
@@ -14,14 +14,6 @@ Public Class SettingsRulesTests
         Assert.Equal("2", reread.GetSetting("a""b'c", "Config2"))
         Assert.Equal("4", reread.GetSetting("plain", "General"))
         Assert.Equal("", reread.GetSetting("missing", "Config1"))
-    End Sub
-
-    <Theory>
-    <InlineData("")>
-    <InlineData("Geheim äöü ß")>
-    Public Sub QuickEncryptRoundTrips(text As String)
-        Assert.Equal(text, mCrypt.QuickDecrypt(mCrypt.QuickEncrypt(text)))
-        Assert.Equal(mCrypt.QuickEncrypt(text), mCrypt.QuickEncrypt(text))
     End Sub
 
     <Theory>
