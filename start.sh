@@ -1,14 +1,14 @@
 #!/usr/bin/env bash
-# Starts one of the programs against the demo server, with its own HOME and Mono registry under run/.
+# Starts one of the programs against the demo server, with its own HOME, Mono registry and temp folder under run/.
 #   bash start.sh admin [file.aec] | explorer [args] | observer | restart [folders]
 set -e
 here=$(cd "$(dirname "$0")" && pwd)
 run="${RUN_DIR:-$here/run}"
-mkdir -p "$run/home" "$run/registry"
+mkdir -p "$run/home" "$run/registry" "$run/tmp"
 # The demo server is copied once, so that the changes of a run stay in the run folder.
 [ -d "$run/server/dwserver" ] || { mkdir -p "$run/server"; cp -r "$here/stubs/DocuWare.Platform.ServerClient/demo/dwserver" "$run/server/"; }
 export HOME="$run/home" MONO_REGISTRY_PATH="$run/registry" MONO_IOMAP=all DW_SERVER_ROOT="$run/server"
-export XDG_CONFIG_HOME="$HOME/.config" MAPI_STANDIN_OUTBOX="$run/outbox" PATH="$here/out/shell:$PATH"
+export XDG_CONFIG_HOME="$HOME/.config" MAPI_STANDIN_OUTBOX="$run/outbox" TMPDIR="$run/tmp" PATH="$here/out/shell:$PATH"
 [ -n "$DISPLAY" ] || xvfb="xvfb-run -a"
 prog="$1"; shift || true
 case "$prog" in

@@ -1964,7 +1964,7 @@ namespace Telmevio.ArchiveXplorer
                         {
                             // OkAll stops further prompts, and OkIndividual asks again for the
                             // next file.
-                            showstoreDialog = result == FieldDialogResult.OkAll;
+                            showstoreDialog = result != FieldDialogResult.OkAll;
                             presetFields = batchCollection = newPresetFields;
                         }
                         if (result == FieldDialogResult.Skip) continue;
@@ -2073,7 +2073,7 @@ namespace Telmevio.ArchiveXplorer
                         FieldDialogResult result = ShowStoreDialog(presetCollection, files.Count > 1, out newPresetFields);
                         if (result == FieldDialogResult.OkAll || result == FieldDialogResult.OkIndividual)
                         {
-                            showStoreDialog = result == FieldDialogResult.OkAll;
+                            showStoreDialog = result != FieldDialogResult.OkAll;
                             presetCollection = newPresetFields;
                         }
                         if (result == FieldDialogResult.Skip)

@@ -72,7 +72,7 @@ internal class FileSaveHelper
 
                 if (lastFile != null)
                 {
-                    path = Path.Combine(_storeBasePath, AddExtensionToName(_filename, lastFile.Extension));
+                    path = lastFile.FullName;
 
                     if (File.Exists(path))
                         pathList.Add(path);

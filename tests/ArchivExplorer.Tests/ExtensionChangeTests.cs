@@ -39,9 +39,11 @@ namespace ArchivExplorer.Tests
             return new[] { "a.txt", "b.txt", "Mahnung" }.Select(n => Path.Combine(folder, n)).ToArray();
         }
 
+        /// <summary>The store dialog on, and NOTES free of the file's folder, so that what is typed there stays for every file.</summary>
         private void StoreDialog()
         {
             _settings.SaveSetting("SHOWSTOREDIALOG", "True", "Config1");
+            _settings.SaveSetting("PROPERTYFOLDER", "", "Config1");
             LegacySettingsProvider.Configs.Initialize(true, false);
         }
 
@@ -95,8 +97,13 @@ namespace ArchivExplorer.Tests
             StoreDialog();
             var weber = (NSEFolder)Host(() => _shell.Resolve(Weber));
             var files = Files().Take(2).ToArray();
-            Run(() => _shell.Drop(weber, Shell.FileData(files)), InDialog(form => { form.Field("NOTES").LeftValue = "Ablage"; form.Press("btnCommitAll"); }));
+            int dialogs = 0;
+            Run(() => _shell.Drop(weber, Shell.FileData(files)), InDialog(form => { dialogs++; form.Field("NOTES").LeftValue = "Ablage"; form.Press("btnCommitAll"); }));
             Assert.Equal(new[] { "Ablage", "Ablage" }, new[] { "a", "b" }.Select(n => Value(Stored(n), "NOTES")));
+            Assert.Equal(1, dialogs);
+            // OK for all asks once; OK asks again for the next file.
+            Run(() => _shell.Drop(weber, Shell.FileData(files)), InDialog(form => { dialogs++; form.Press("btnCommit"); }));
+            Assert.Equal(3, dialogs);
             int count = Documents().Count;
             Run(() => _shell.Drop(weber, Shell.FileData(files)), InDialog(form => form.Press("btnCancel")), DialogResult.Yes);
             Assert.Equal(count, Documents().Count);
@@ -107,8 +114,10 @@ namespace ArchivExplorer.Tests
         {
             StoreDialog();
             var weber = (NSEFolder)Host(() => _shell.Resolve(Weber));
-            Run(() => _shell.Drop(weber, Shell.ContentData(Files().Take(2))), InDialog(form => { form.Field("NOTES").LeftValue = "Anhang"; form.Press("btnCommitAll"); }));
+            int dialogs = 0;
+            Run(() => _shell.Drop(weber, Shell.ContentData(Files().Take(2))), InDialog(form => { dialogs++; form.Field("NOTES").LeftValue = "Anhang"; form.Press("btnCommitAll"); }));
             Assert.Equal(new[] { "Anhang", "Anhang" }, new[] { "a", "b" }.Select(n => Value(Stored(n), "NOTES")));
+            Assert.Equal(1, dialogs);
             Assert.Equal("Weber AG", Value(Stored("b"), "COMPANY"));
         }
 
@@ -256,19 +265,23 @@ namespace ArchivExplorer.Tests
             var opened = Host(() => _shell.OpenDialog(folder, Items(Invoice, "RE-1006.pdf")));
             Assert.False(new FileInfo(opened.Single().Replace('\\', '/')).IsReadOnly);
             Assert.True(File.Exists(opened.Single().Replace('\\', '/') + ".sync"));
-            Thread.Sleep(2100);
-            string letter = Path.Combine(Root, "Brief.txt");
-            File.WriteAllText(letter, "Brief");
-            Run(() =>
+            // A name without extension is found as it is. The extension takes one OK in two seconds.
+            foreach (string letter in new[] { Path.Combine(Root, "Brief.txt"), Path.Combine(Root, "Notiz") })
             {
-                // The helper stores in the background and reports through the window's message loop.
-                int shown = UiDriver.MessagesShown;
-                _shell.SaveDialog(folder, letter);
-                for (var until = DateTime.Now.AddSeconds(30); UiDriver.MessagesShown == shown && DateTime.Now < until; Thread.Sleep(50))
-                    Application.DoEvents();
-            });
-            Assert.Contains("The file was stored in the archive.", _messages);
+                Thread.Sleep(2100);
+                File.WriteAllText(letter, "Brief");
+                Run(() =>
+                {
+                    // The helper stores in the background and reports through the window's message loop.
+                    int shown = UiDriver.MessagesShown;
+                    _shell.SaveDialog(folder, letter);
+                    for (var until = DateTime.Now.AddSeconds(30); UiDriver.MessagesShown == shown && DateTime.Now < until; Thread.Sleep(50))
+                        Application.DoEvents();
+                });
+            }
+            Assert.Equal(new[] { "The file was stored in the archive.", "The file was stored in the archive." }, _messages.Where(m => m.Contains("archive")));
             Assert.Equal(("Weber AG", "7"), (Value(Stored("Brief"), "COMPANY"), Value(Stored("Brief"), "RATE")));
+            Assert.NotNull(Stored("Notiz"));
         }
     }
 }
