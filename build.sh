@@ -21,6 +21,8 @@ cc -shared -fPIC -O2 -o out/libmapi32.so stubs/Win32/mapi32.c
 mkdir -p out/shell
 cp "$(command -v mono-sgen)" out/shell/explorer-mono
 install -m 755 stubs/Explorer/explorer.sh out/shell/explorer.exe
+# The system's opener (browser, applications for file types) beside it: the stand-in that records what it opens.
+install -m 755 stubs/Opener/xdg-open out/shell/xdg-open
 
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"

@@ -8,7 +8,7 @@ mkdir -p "$run/home" "$run/registry" "$run/tmp"
 # The demo server is copied once, so that the changes of a run stay in the run folder.
 [ -d "$run/server/dwserver" ] || { mkdir -p "$run/server"; cp -r "$here/stubs/DocuWare.Platform.ServerClient/demo/dwserver" "$run/server/"; }
 export HOME="$run/home" MONO_REGISTRY_PATH="$run/registry" MONO_IOMAP=all DW_SERVER_ROOT="$run/server"
-export XDG_CONFIG_HOME="$HOME/.config" MAPI_STANDIN_OUTBOX="$run/outbox" TMPDIR="$run/tmp" PATH="$here/out/shell:$PATH"
+export XDG_CONFIG_HOME="$HOME/.config" MAPI_STANDIN_OUTBOX="$run/outbox" OPENER_STANDIN_OUTBOX="$run/opened" TMPDIR="$run/tmp" PATH="$here/out/shell:$PATH"
 [ -n "$DISPLAY" ] || xvfb="xvfb-run -a"
 prog="$1"; shift || true
 case "$prog" in

@@ -669,7 +669,7 @@ namespace Telmevio.ArchiveXplorer
             try
             {
                 AddRecentLocation(FullPath, CurrentProfile.MaximumRecentLocations);
-                Process.Start(fileToOpen);
+                Win32.ShellExecute(fileToOpen);
             }
             catch (Exception ex)
             {
@@ -834,7 +834,7 @@ namespace Telmevio.ArchiveXplorer
             if (forceResultList)
                 URL = URL.Replace("&p=V", "&p=RLV");
             string url = URL + "&did=" + docId.ToString();
-            Process.Start(url);
+            Win32.ShellExecute(url);
         }
 
         [Localizable(false)]
@@ -860,7 +860,7 @@ namespace Telmevio.ArchiveXplorer
                 }
             }
             string url = URL + Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(sbSearch.ToString()));
-            Process.Start(url);
+            Win32.ShellExecute(url);
         }
 
         public void CreateFolder(IntPtr hWnd)

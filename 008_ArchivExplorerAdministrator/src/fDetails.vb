@@ -807,7 +807,7 @@ Public Class fDetails
                 If Not DID = "" Then
                     ' The URL must already contain a query string, because "&did=" is appended.
                     ' Example: "...?fc=X" with 42 becomes "...?fc=X&did=42".
-                    Process.Start(_URL.Text & "&did=" & Uri.EscapeDataString(DID))
+                    Telmevio.Common.Win32.ShellExecute(_URL.Text & "&did=" & Uri.EscapeDataString(DID))
                 End If
             End If
         End If

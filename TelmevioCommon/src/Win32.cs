@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.Runtime.InteropServices;
 using System.Text;
 
@@ -49,6 +50,19 @@ namespace Telmevio.Common
                 return;
             PostMessageW(hWnd, WM_KEYDOWN, VK_F5, IntPtr.Zero);
             PostMessageW(hWnd, WM_KEYUP, VK_F5, IntPtr.Zero);
+        }
+
+        /// <summary>
+        /// Opens a URL or a document with the program the system associates with it. Windows' shell
+        /// does it for Process.Start; Mono's shell execute finds the system's opener (xdg-open) but
+        /// never starts it, so there the opener is started directly.
+        /// </summary>
+        public static void ShellExecute(string target)
+        {
+            if (Environment.OSVersion.Platform != PlatformID.Unix)
+                Process.Start(target);
+            else
+                Process.Start(new ProcessStartInfo("xdg-open", "\"" + target.Replace("\\", "\\\\").Replace("\"", "\\\"") + "\"") { UseShellExecute = false });
         }
     }
 }

@@ -1,6 +1,9 @@
+// Stand-in for an Explorer window, part of the Explorer stand-in: one folder of the namespace
+// extension with its items, columns and menus, open, drop and refresh (F5).
 using System;
 using System.Drawing;
 using System.Linq;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using LogicNP.EZNamespaceExtensions;
 
@@ -38,6 +41,33 @@ namespace Explorer
             _address.KeyDown += (sender, e) => { if (e.KeyCode == Keys.Enter) Show(_address.Text, null); };
             KeyDown += (sender, e) => { if (e.KeyCode == Keys.F5) Show(_address.Text, null); };
             Load += (sender, e) => Show(path, select);
+            // Mono raises no Activated without a window manager: the window becomes active when shown and when clicked.
+            Shown += (sender, e) => NameActive(Handle);
+            _list.MouseDown += (sender, e) => NameActive(Handle);
+        }
+
+        [DllImport("libX11.so.6")]
+        private static extern IntPtr XOpenDisplay(IntPtr name);
+        [DllImport("libX11.so.6")]
+        private static extern IntPtr XDefaultRootWindow(IntPtr display);
+        [DllImport("libX11.so.6")]
+        private static extern IntPtr XInternAtom(IntPtr display, string name, bool onlyIfExists);
+        [DllImport("libX11.so.6")]
+        private static extern int XChangeProperty(IntPtr display, IntPtr window, IntPtr property, IntPtr type, int format, int mode, ref IntPtr data, int count);
+        [DllImport("libX11.so.6")]
+        private static extern int XFlush(IntPtr display);
+        private static IntPtr _display;
+
+        /// <summary>
+        /// Names the window active on the root (_NET_ACTIVE_WINDOW, 32-bit window type, replaced), as a
+        /// window manager does; without one the extension's GetForegroundWindow finds it there.
+        /// </summary>
+        private static void NameActive(IntPtr window)
+        {
+            if (_display == IntPtr.Zero && (_display = XOpenDisplay(IntPtr.Zero)) == IntPtr.Zero)
+                return;
+            XChangeProperty(_display, XDefaultRootWindow(_display), XInternAtom(_display, "_NET_ACTIVE_WINDOW", false), (IntPtr)33, 32, 0, ref window, 1);
+            XFlush(_display);
         }
 
         private NSEItem[] Selected() => _list.SelectedItems.Cast<ListViewItem>().Select(i => (NSEItem)i.Tag).ToArray();

@@ -147,18 +147,26 @@ namespace Explorer
             Execute(folder, children, "copy");
             var written = new List<string>();
             foreach (var child in Clipboard?.Children ?? new NSEItem[0])
-            {
-                var descriptor = child.GetFileDescriptor();
-                string path = Path.Combine(target, descriptor.FileName);
-                if (descriptor.Attributes.HasFlag(FileAttributes.Directory))
-                    Directory.CreateDirectory(path);
-                else
-                    using (var source = child.GetStream())
-                    using (var file = File.Create(path))
-                        source?.CopyTo(file);
-                written.Add(path);
-            }
+                Write(child, target, written);
             return written;
+        }
+
+        /// <summary>Writes an item's file, or a folder with its documents and subfolders, which the shell browses for them.</summary>
+        private void Write(NSEItem item, string target, List<string> written)
+        {
+            var descriptor = item.GetFileDescriptor();
+            string path = Path.Combine(target, descriptor.FileName);
+            if (descriptor.Attributes.HasFlag(FileAttributes.Directory))
+            {
+                Directory.CreateDirectory(path);
+                foreach (var child in item is NSEFolder folder ? Children(folder) : new List<NSEItem>())
+                    Write(child, path, written);
+            }
+            else
+                using (var source = item.GetStream())
+                using (var file = File.Create(path))
+                    source?.CopyTo(file);
+            written.Add(path);
         }
 
         /// <summary>Files on disk as the shell hands them to a drop or a paste.</summary>

@@ -1,6 +1,7 @@
 /* Stand-in for the Windows user32.dll functions that Telmevio.Common.Win32 calls, on X11: window
  * handles are X windows (as Mono's Windows Forms makes them), titles their WM_NAME, the foreground
- * window the one holding the input focus, and a posted key message a key event sent to the window.
+ * window the one holding the input focus (or else the one named active on the root), and a posted
+ * message a message in the window's queue.
  * Each call is recorded in the file WIN32_STANDIN_LOG names, when it is set. */
 #include <stdarg.h>
 #include <stdint.h>
@@ -8,10 +9,7 @@
 #include <stdlib.h>
 #include <string.h>
 #include <X11/Xlib.h>
-#include <X11/keysym.h>
-
-#define WM_KEYDOWN 0x100
-#define WM_KEYUP 0x101
+#include <X11/Xatom.h>
 
 static Display *display(void)
 {
@@ -101,6 +99,47 @@ int GetWindowTextW(void *hwnd, uint16_t *text, int max)
     return max > 0 ? widen(name, text, max) : 0;
 }
 
+/* The window named active on the root (_NET_ACTIVE_WINDOW, as a window manager names it; the Explorer
+ * stand-in names its form there), while it or its top-level window is shown; else 0. */
+static Window active(Display *d)
+{
+    Window root, parent, *children = NULL, *inner, named = 0, found = 0;
+    unsigned int count = 0, innerCount, i, j;
+    unsigned long items, after;
+    unsigned char *data = NULL;
+    Atom type;
+    int format;
+    XWindowAttributes attributes;
+    if (XGetWindowProperty(d, DefaultRootWindow(d), XInternAtom(d, "_NET_ACTIVE_WINDOW", False), 0, 1, False, XA_WINDOW,
+                           &type, &format, &items, &after, &data) == Success && data)
+    {
+        if (items == 1)
+            named = *(Window *)data;
+        XFree(data);
+    }
+    if (named && XQueryTree(d, DefaultRootWindow(d), &root, &parent, &children, &count))
+    {
+        for (i = 0; i < count && !found; i++)
+        {
+            if (!XGetWindowAttributes(d, children[i], &attributes) || attributes.map_state != IsViewable)
+                continue;
+            if (children[i] == named)
+                found = named;
+            else if (XQueryTree(d, children[i], &root, &parent, &inner, &innerCount))
+            {
+                for (j = 0; j < innerCount; j++)
+                    if (inner[j] == named)
+                        found = named;
+                if (inner)
+                    XFree(inner);
+            }
+        }
+        if (children)
+            XFree(children);
+    }
+    return found;
+}
+
 void *GetForegroundWindow(void)
 {
     Display *d = display();
@@ -108,9 +147,10 @@ void *GetForegroundWindow(void)
     int revert;
     if (d)
         XGetInputFocus(d, &focus, &revert);
-    if (focus == PointerRoot || focus == None)
-        focus = 0;
-    focus = d && focus ? toplevel(d, focus) : 0;
+    if (focus == PointerRoot || focus == None || (d && focus == DefaultRootWindow(d)))
+        focus = d ? active(d) : 0;
+    else
+        focus = d ? toplevel(d, focus) : 0;
     record("GetForegroundWindow %lx", (unsigned long)focus);
     return (void *)focus;
 }
@@ -135,23 +175,26 @@ void *FindWindowW(const uint16_t *className, const uint16_t *windowName)
     return (void *)found;
 }
 
-/* Key messages become key events at the window; virtual key codes name X key symbols. */
+/* A posted message goes into the window's message queue as Mono's Windows Forms posts one: a client
+ * message _SWF_PostMessageAtom with the handle, message, wParam and lParam. */
 int PostMessageW(void *hwnd, unsigned int message, uintptr_t wParam, intptr_t lParam)
 {
     Display *d = display();
-    XKeyEvent event;
-    KeySym symbol = wParam >= 0x70 && wParam <= 0x87 ? XK_F1 + (wParam - 0x70) : (KeySym)wParam;
+    XClientMessageEvent event;
     record("PostMessage %lx %x %lx", (unsigned long)hwnd, message, (unsigned long)wParam);
-    if (!d || !hwnd || (message != WM_KEYDOWN && message != WM_KEYUP))
-        return d && hwnd;
+    if (!d || !hwnd)
+        return 0;
     memset(&event, 0, sizeof event);
-    event.type = message == WM_KEYDOWN ? KeyPress : KeyRelease;
+    event.type = ClientMessage;
     event.display = d;
     event.window = (Window)hwnd;
-    event.root = DefaultRootWindow(d);
-    event.same_screen = True;
-    event.keycode = XKeysymToKeycode(d, symbol);
-    XSendEvent(d, (Window)hwnd, True, message == WM_KEYDOWN ? KeyPressMask : KeyReleaseMask, (XEvent *)&event);
+    event.message_type = XInternAtom(d, "_SWF_PostMessageAtom", False);
+    event.format = 32;
+    event.data.l[0] = (long)hwnd;
+    event.data.l[1] = (long)message;
+    event.data.l[2] = (long)wParam;
+    event.data.l[3] = (long)lParam;
+    XSendEvent(d, (Window)hwnd, False, NoEventMask, (XEvent *)&event);
     XFlush(d);
     return 1;
 }

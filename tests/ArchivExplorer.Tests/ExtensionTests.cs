@@ -65,18 +65,40 @@ namespace ArchivExplorer.Tests
             Assert.Equal(3, Names(folder).Count(n => n.StartsWith("RE-")));
         }
 
+        /// <summary>Runs the verb and returns what the system's opener (the stand-in beside the tests in shell/) was asked to open.</summary>
+        private string Opened(string folder, string item, string verb)
+        {
+            string outbox = Path.Combine(Root, "opened"), list = Path.Combine(outbox, "opened.txt");
+            Environment.SetEnvironmentVariable("OPENER_STANDIN_OUTBOX", outbox);
+            Environment.SetEnvironmentVariable("PATH", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "shell") + ":" + Environment.GetEnvironmentVariable("PATH"));
+            int before = File.Exists(list) ? File.ReadAllLines(list).Length : 0;
+            Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(folder), Items(folder, item), verb); return 0; });
+            TestServer.Until(() => File.ReadAllLines(list).Length > before, 10);
+            return File.ReadAllLines(list).Last();
+        }
+
         [Fact]
         public void OpenDownloadsTheDocumentReadOnlyAndRemembersTheLocation()
         {
             string folder = @"DocuWare\Verträge\Weber AG";
-            Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(folder), Items(folder, "2.txt"), "actionOpen"); return 0; });
+            string opened = Opened(folder, "2.txt", "actionOpen");
             string local = Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "2.txt", SearchOption.AllDirectories).Single();
+            Assert.Equal(local, opened.Replace('\\', '/'));
             Assert.True(new FileInfo(local).IsReadOnly);
             Assert.Equal("VE-1002 Weber AG", File.ReadAllText(local).Trim());
             // The location is remembered and browses like the folder itself.
             Assert.Equal(new[] { "Verträge" }, Names(@"DocuWare\Recent locations"));
             Assert.Equal(new[] { "Weber AG" }, Names(@"DocuWare\Recent locations\Verträge"));
             Assert.Equal(new[] { "2.txt", "6.txt" }, Names(@"DocuWare\Recent locations\Verträge\Weber AG"));
+        }
+
+        [Fact]
+        public void WebClientVerbsHandTheDocumentOrTheFoldersQueryToTheBrowser()
+        {
+            Assert.Equal("http://dwserver/DocuWare/Platform/WebClient&did=6", Opened(Cabinet + @"\Weber AG\Rechnung\7", "RE-1006.pdf", "actionOpenWebClient"));
+            string url = Opened(Cabinet + @"\Weber AG\Rechnung", "7", "actionOpenWebResultList");
+            Assert.Equal("[COMPANY]=\"Weber AG\" AND [DOCTYPE]=\"Rechnung\" AND [RATE]=\"7\"",
+                System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(url.Substring(url.IndexOf("&q=") + 3))));
         }
 
         [Fact]
