@@ -7,9 +7,8 @@ Public Class fLoginSet
 
     Dim isoLang As Byte = fMain.isoLang
     Friend WithEvents PasswordTextBox As New TextBox With {.UseSystemPasswordChar = True, .Location = New Point(12, 32), .Width = 260}
-    Friend WithEvents ConfirmTextBox As New TextBox With {.UseSystemPasswordChar = True, .Location = New Point(12, 80), .Width = 260}
-    Friend WithEvents OK As New Button With {.Text = "OK", .Location = New Point(116, 116)}
-    Friend WithEvents Cancel As New Button With {.Location = New Point(197, 116), .DialogResult = DialogResult.Cancel}
+    Friend WithEvents OK As New Button With {.Text = "OK", .Location = New Point(116, 68)}
+    Friend WithEvents Cancel As New Button With {.Location = New Point(197, 68), .DialogResult = DialogResult.Cancel}
 
     Public Sub New()
         Text = "ArchivExplorer"
@@ -17,20 +16,15 @@ Public Class fLoginSet
         MaximizeBox = False
         MinimizeBox = False
         StartPosition = FormStartPosition.CenterParent
-        ClientSize = New Size(284, 151)
+        ClientSize = New Size(284, 103)
         Cancel.Text = IIf(isoLang = 1, "Cancel", "Abbrechen")
         Controls.Add(New Label With {.Text = IIf(isoLang = 1, "New password:", "Neues Passwort:"), .Location = New Point(12, 12), .AutoSize = True})
-        Controls.Add(New Label With {.Text = IIf(isoLang = 1, "Confirm password:", "Passwort bestätigen:"), .Location = New Point(12, 60), .AutoSize = True})
-        Controls.AddRange(New Control() {PasswordTextBox, ConfirmTextBox, OK, Cancel})
+        Controls.AddRange(New Control() {PasswordTextBox, OK, Cancel})
         AcceptButton = OK
         CancelButton = Cancel
     End Sub
 
     Private Sub OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OK.Click
-        If PasswordTextBox.Text <> ConfirmTextBox.Text Then
-            MessageBox.Show(IIf(isoLang = 1, "The passwords do not match", "Die Passwörter stimmen nicht überein"), "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Return
-        End If
         Dim myS As New Settings
         myS.SaveSetting("CONFIDENT", mCrypt.QuickEncrypt(PasswordTextBox.Text), "General")
         DialogResult = DialogResult.OK

@@ -15,13 +15,11 @@ namespace DevExpress.XtraEditors.DXErrorProvider
 
     public class ValidationFailedEventArgs : EventArgs
     {
-        public ValidationFailedEventArgs(Control invalidControl, string errorText)
+        public ValidationFailedEventArgs(string errorText)
         {
-            InvalidControl = invalidControl;
             ErrorText = errorText;
         }
 
-        public Control InvalidControl { get; }
         public string ErrorText { get; }
     }
 
@@ -82,7 +80,7 @@ namespace DevExpress.XtraEditors.DXErrorProvider
                 return true;
             }
             _errors.SetError(control, rule.ErrorText ?? string.Empty);
-            ValidationFailed?.Invoke(this, new ValidationFailedEventArgs(control, rule.ErrorText));
+            ValidationFailed?.Invoke(this, new ValidationFailedEventArgs(rule.ErrorText));
             return false;
         }
 

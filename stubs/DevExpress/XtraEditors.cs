@@ -16,13 +16,11 @@ namespace DevExpress.XtraEditors.Controls
 {
     public class ChangingEventArgs : CancelEventArgs
     {
-        public ChangingEventArgs(object oldValue, object newValue)
+        public ChangingEventArgs(object newValue)
         {
-            OldValue = oldValue;
             NewValue = newValue;
         }
 
-        public object OldValue { get; }
         public object NewValue { get; set; }
     }
 
@@ -248,7 +246,7 @@ namespace DevExpress.XtraEditors
         {
             if (_reverting)
                 return;
-            var args = new ChangingEventArgs(_accepted, Text);
+            var args = new ChangingEventArgs(Text);
             EditValueChanging?.Invoke(this, args);
             if (args.Cancel)
             {
@@ -300,7 +298,7 @@ namespace DevExpress.XtraEditors
         {
             if (_reverting)
                 return;
-            var args = new ChangingEventArgs(_accepted, Value);
+            var args = new ChangingEventArgs(Value);
             EditValueChanging?.Invoke(this, args);
             if (args.Cancel)
             {

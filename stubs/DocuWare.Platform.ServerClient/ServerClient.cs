@@ -315,7 +315,7 @@ namespace DocuWare.Platform.ServerClient
             int count = expression.Count > 0 ? expression.Count : hits.Count;
             return new DocumentsQueryResult
             {
-                Count = new CountPlusValue { Value = hits.Count, HasMore = hits.Count > count },
+                Count = new CountPlusValue { Value = hits.Count },
                 Items = hits.Take(count).Select(d => new Document(Cabinet, d)).ToList(),
             };
         }
@@ -381,7 +381,6 @@ namespace DocuWare.Platform.ServerClient
     public class CountPlusValue
     {
         public int Value { get; set; }
-        public bool HasMore { get; set; }
     }
 
     public class DocumentsQueryResult
@@ -394,7 +393,6 @@ namespace DocuWare.Platform.ServerClient
     {
         public bool IsCheckedOut { get; set; }
         public bool IsDBRecord { get; set; }
-        public bool IsLocked { get; set; }
     }
 
     public class LockInfo
@@ -432,7 +430,6 @@ namespace DocuWare.Platform.ServerClient
             {
                 IsCheckedOut = document.Attribute("checkedOutBy") != null,
                 IsDBRecord = (bool?)document.Attribute("record") ?? false,
-                IsLocked = document.Attribute("lockedBy") != null,
             };
             LockedBy = (string)document.Attribute("lockedBy");
         }

@@ -11,7 +11,7 @@ using Pig = UglyToad.PdfPig;
 
 namespace Vintasoft.Imaging.Pdf
 {
-    public enum PdfFormat { Pdf_14, Pdf_16, Pdf_17 }
+    public enum PdfFormat { Pdf_16 }
 
     public class PdfDocument : IDisposable
     {

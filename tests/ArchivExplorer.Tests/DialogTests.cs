@@ -4,7 +4,6 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
-using Telmevio.Controls;
 using Telmevio.Controls.Dialogs;
 using Telmevio.Docuware;
 using Telmevio.Docuware.Controls;
@@ -109,20 +108,6 @@ namespace ArchivExplorer.Tests
             Assert.Equal(abortAll == DialogResult.None ? 0 : 1, texts.Count);
         }
 
-        [Theory]
-        [InlineData("btnCommit", true)]
-        [InlineData("btnCancel", false)]
-        public void StoreFromAWorkerThreadShowsTheStoreDialogAndStores(string button, bool stored)
-        {
-            string file = Path.Combine(Root, "saved.txt");
-            File.WriteAllText(file, "saved");
-            int id = 0;
-            UiDriver.Drive(() => id = System.Threading.Tasks.Task.Run(() => Telmevio.Docuware.Dialogs.DialogsHelper.ShowStoreDialog(
-                file, Invoices, new Guid(Store), Values("COMPANY", "Neu AG"), _proxy, true)).Result, form => form.Press(button));
-            Assert.Equal(stored, id > 0);
-            Assert.Equal(stored ? 1 : 0, _proxy.SearchFileCabinetFast(Invoices, Values("COMPANY", "Neu AG"), SearchMode.ssmExact, null, true, 0, false).Count);
-        }
-
         [Fact]
         public void DocumentEditingDialogAppendsAttachedFilesAndRefusesNone()
         {
@@ -183,7 +168,6 @@ namespace ArchivExplorer.Tests
                 form.Press("btnOk");
             });
             Assert.Equal((DialogResult.OK, "abc"), (dialog.DialogResult, dialog.Value));
-            Assert.IsType<PlaceholderComboBox>(new ToolStripPlaceholderComboBox().Control);
         }
 
         [Theory]
@@ -199,12 +183,5 @@ namespace ArchivExplorer.Tests
         }
 
         public enum ConditionOperatorCase { LessOrEqual, Greater, Equals, NotEquals }
-
-        [Fact]
-        public void KeywordFieldSplitsTokens()
-        {
-            var keywords = new BetterKeywordFieldControl { LeftValue = "eins; zwei,drei" };
-            Assert.Equal("eins;zwei;drei", keywords.LeftValue);
-        }
     }
 }

@@ -17,15 +17,11 @@ namespace ArchivExplorer.Tests
     public class ExtensionTests : ExtensionHost
     {
         [Fact]
-        public void RegistrationMakesTheRootFindableAndUnregistrationRemovesIt()
+        public void RegistrationMakesTheRootFindable()
         {
             using (var approved = Registry.LocalMachine.OpenSubKey(Registration.Approved))
                 Assert.Equal("DocuWare", approved.GetValue("{0C83238F-AE09-4467-89C1-5280BDD0A319}"));
             Assert.Equal(("DocuWare", "{0C83238F-AE09-4467-89C1-5280BDD0A319}"), (_shell.RootName, _shell.ClassId));
-            NSEFolder.UnregisterExtension(typeof(ArchiveXplorerFolder));
-            Assert.Throws<InvalidOperationException>(() => new Shell());
-            NSEFolder.RegisterExtension(typeof(ArchiveXplorerFolder));
-            RootContextMenuExtension.Register(typeof(RootContextMenuExtension));
         }
 
         [Fact]

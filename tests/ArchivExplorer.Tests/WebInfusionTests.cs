@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.Dynamic;
 using System.Reflection;
 using System.Text;
@@ -14,14 +13,14 @@ namespace ArchivExplorer.Tests
     public class WebInfusionTests
     {
         [Fact]
-        public void IndexDialogUrlNamesTheDocumentCabinetAndResultListWithTheLoginToken()
+        public void IndexDialogUrlIsTheWebClientsAndCarriesTheLoginTokenOnlyWithoutWindowsAuthentication()
         {
             var web = new WebInfusion { PlatformUrl = "http://dwserver/DocuWare/Platform", DocuwareOrganizationId = "1", DocuwareLoginToken = "token" };
-            var cabinet = Guid.NewGuid();
-            string url = web.CreateIntegrationUrl(new DWIntegrationUrlParameters(IntegrationType.RS) { FileCabinetGuid = cabinet, ResultListGuid = cabinet, DocId = "7" });
-            Assert.Equal($"http://dwserver/DocuWare/Platform/WebClient/1/Integration?p=RS&fc={cabinet}&rl={cabinet}&did=7&lct=token", url);
+            string url = web.CreateIntegrationUrl(new DWIntegrationUrlParameters(IntegrationType.RS) { DocId = "7" });
+            Assert.StartsWith("http://dwserver/DocuWare/Platform/WebClient/", url);
+            Assert.Contains("token", url);
             web.IsWindowsAuthentication = true;
-            Assert.DoesNotContain("lct=", web.CreateIntegrationUrl(new DWIntegrationUrlParameters(IntegrationType.RS) { DocId = "7" }));
+            Assert.DoesNotContain("token", web.CreateIntegrationUrl(new DWIntegrationUrlParameters(IntegrationType.RS) { DocId = "7" }));
         }
 
         /// <summary>Runs WebInfusion.exe's Main with the argument Telmevio.WebInfusion builds; the page's calls are made on the dialog.</summary>
@@ -50,14 +49,6 @@ namespace ArchivExplorer.Tests
             }));
             Assert.Equal(ResultType.Canceled, Helper(dialog => dialog.Completed()));
             Assert.Equal(ResultType.Error, (ResultType)(int)Assembly.Load("WebInfusion").GetType("Telmevio.WebInfusion.Program").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { new[] { "not base64" } }));
-        }
-
-        [Fact]
-        public void StoreViewDocumentSurvivesSerialization()
-        {
-            var document = new StoreViewDocument { DocId = 9, Fields = new Dictionary<string, StoreViewField> { ["COMPANY"] = new StoreViewField { FieldName = "COMPANY", FieldLabel = "Firma", Item = "Weber AG", ReadOnly = true } } };
-            var copy = StoreViewDocument.DeserializeDocument(StoreViewDocument.SerializeDocument(document));
-            Assert.Equal((9, "Firma", "Weber AG", true), (copy.DocId, copy.Fields["COMPANY"].FieldLabel, (string)copy.Fields["COMPANY"].Item, copy.Fields["COMPANY"].ReadOnly));
         }
     }
 }

@@ -230,7 +230,6 @@ Public Class AdminJobTests
               Sub(f)
                   Dim d = DirectCast(f, fLoginSet)
                   d.PasswordTextBox.Text = "secret"
-                  d.ConfirmTextBox.Text = "secret"
                   d.OK.PerformClick()
               End Sub)
         main.Dispose()

@@ -4,26 +4,23 @@ using System;
 
 namespace LogicNP.EZNamespaceExtensions
 {
-    public enum NSETarget { NSE_TARGETINFO_DEFAULT, NSE_TARGETINFO_DESKTOP, NSE_TARGETINFO_MYCOMPUTER }
+    public enum NSETarget { NSE_TARGETINFO_DEFAULT }
 
     [Flags]
     public enum NSEItemAttributes
     {
-        None = 0,
         NSE_ITEMATTRIBUTE_COPYABLE = 0x1,
         NSE_ITEMATTRIBUTE_MOVEABLE = 0x2,
         NSE_ITEMATTRIBUTE_LINKABLE = 0x4,
         NSE_ITEMATTRIBUTE_CANRENAME = 0x10,
         NSE_ITEMATTRIBUTE_DELETABLE = 0x20,
         NSE_ITEMATTRIBUTE_DROPTARGET = 0x100,
-        NSE_ITEMATTRIBUTE_FILESYSANCESTOR = 0x10000000,
-        NSE_ITEMATTRIBUTE_FILESYSTEMANCESTOR = NSE_ITEMATTRIBUTE_FILESYSANCESTOR,
+        NSE_ITEMATTRIBUTE_FILESYSTEMANCESTOR = 0x10000000,
         NSE_ITEMATTRIBUTE_FOLDER = 0x20000000,
         NSE_ITEMATTRIBUTE_FILESYSTEM = 0x40000000,
         NSE_ITEMATTRIBUTE_HASSUBFOLDER = unchecked((int)0x80000000),
         NSE_ITEMATTRIBUTE_BROWSABLE = 0x8000000,
         NSEItemAttribute_SFGAO_CANCOPY = NSE_ITEMATTRIBUTE_COPYABLE,
-        NSEItemAttribute_SFGAO_CANMOVE = NSE_ITEMATTRIBUTE_MOVEABLE,
         NSEItemAttribute_SFGAO_CANLINK = NSE_ITEMATTRIBUTE_LINKABLE,
         NSEItemAttribute_SFGAO_CANRENAME = NSE_ITEMATTRIBUTE_CANRENAME,
         NSEItemAttribute_SFGAO_CANDELETE = NSE_ITEMATTRIBUTE_DELETABLE,
@@ -33,7 +30,7 @@ namespace LogicNP.EZNamespaceExtensions
 
     public enum IconExtractMode { IconFile, IconIndex, NSE_ICON_USE_INDEX = IconFile }
 
-    public enum ShellColumnDataType { VT_LPWSTR = 31, VT_UI8 = 21, VT_DATE = 7, ShellColumnDataType_String = VT_LPWSTR, ShellColumnDataType_DateTime = VT_DATE }
+    public enum ShellColumnDataType { VT_LPWSTR = 31, VT_UI8 = 21, VT_DATE = 7, ShellColumnDataType_DateTime = VT_DATE }
 
     public enum VarType { VT_EMPTY = 0, VT_DATE = 7, VT_BSTR = 8, VT_UI8 = 21 }
 
@@ -43,13 +40,11 @@ namespace LogicNP.EZNamespaceExtensions
     [Flags]
     public enum DisplayNameFlags
     {
-        NSE_DISPLAYNAME_NORMAL = 0,
         NSE_DISPLAYNAME_INFOLDER = 1,
-        NSE_DISPLAYNAME_FORADDRESSBAR = 0x4000,
         NSE_DISPLAYNAME_NAMESPACE_FORPARSING = 0x8000,
         NSE_DISPLAYNAME_FILESYSPATH = 0x10000,
         InFolder = NSE_DISPLAYNAME_INFOLDER,
-        ForAddressBar = NSE_DISPLAYNAME_FORADDRESSBAR,
+        ForAddressBar = 0x4000,
         ForParsing = NSE_DISPLAYNAME_NAMESPACE_FORPARSING,
     }
 
@@ -70,8 +65,8 @@ namespace LogicNP.EZNamespaceExtensions
 
     public enum OverlayIconType { DefaultOverlayIcon, ShortcutOverlayIcon }
 
-    public enum CachingPolicy { Default, DoNotCache }
+    public enum CachingPolicy { Default }
 
     [Flags]
-    public enum GetSystemIconIndexFlags { LargeIcon = 0, SmallIcon = 1, SelectedIcon = 2 }
+    public enum GetSystemIconIndexFlags { SelectedIcon = 2 }
 }
