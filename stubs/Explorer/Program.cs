@@ -154,24 +154,24 @@ namespace Explorer
 
         private static int _messages;
 
-        /// <summary>Whether an older process runs the stand-in as the shell: this program with no arguments.</summary>
+        private static FileStream _shellLock;
+
+        /// <summary>
+        /// Whether another process runs the stand-in as the shell (this program with no arguments): the
+        /// shell holds a lock in the temp folder while it runs, so of two started at once one stays.
+        /// </summary>
         private static bool ShellRunning()
         {
-            int self = System.Diagnostics.Process.GetCurrentProcess().Id;
-            foreach (var process in Directory.Exists("/proc") ? Directory.GetDirectories("/proc") : new string[0])
+            try
             {
-                try
-                {
-                    var command = File.ReadAllText(Path.Combine(process, "cmdline")).Split(new[] { '\0' }, StringSplitOptions.RemoveEmptyEntries);
-                    // Of two shells started at once the older one stays, also while its script has not yet become the runtime.
-                    if (int.TryParse(Path.GetFileName(process), out int pid) && pid < self && command.Length == 2 && command[1].EndsWith("explorer.exe"))
-                        return true;
-                }
-                catch (IOException)
-                {
-                }
+                _shellLock = new FileStream(Path.Combine(Path.GetTempPath(), "explorer-shell.lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+                _shellLock.Lock(0, 1);
+                return false;
             }
-            return false;
+            catch (IOException)
+            {
+                return true;
+            }
         }
 
         private static string FolderPath(List<string> args, string command) => command == "verb" ? args[2] : args[1];

@@ -265,6 +265,10 @@ namespace ArchivExplorer.Tests
             var opened = Host(() => _shell.OpenDialog(folder, Items(Invoice, "RE-1006.pdf")));
             Assert.False(new FileInfo(opened.Single().Replace('\\', '/')).IsReadOnly);
             Assert.True(File.Exists(opened.Single().Replace('\\', '/') + ".sync"));
+            // Mono posts a Windows Forms context's work to the thread that first used Windows Forms, which
+            // need not be this test's; with a plain context the helper reports from the thread pool.
+            var context = SynchronizationContext.Current;
+            SynchronizationContext.SetSynchronizationContext(new SynchronizationContext());
             // A name without extension is found as it is. The extension takes one OK in two seconds.
             foreach (string letter in new[] { Path.Combine(Root, "Brief.txt"), Path.Combine(Root, "Notiz") })
             {
@@ -279,6 +283,7 @@ namespace ArchivExplorer.Tests
                         Application.DoEvents();
                 });
             }
+            SynchronizationContext.SetSynchronizationContext(context);
             Assert.Equal(new[] { "The file was stored in the archive.", "The file was stored in the archive." }, _messages.Where(m => m.Contains("archive")));
             Assert.Equal(("Weber AG", "7"), (Value(Stored("Brief"), "COMPANY"), Value(Stored("Brief"), "RATE")));
             Assert.NotNull(Stored("Notiz"));

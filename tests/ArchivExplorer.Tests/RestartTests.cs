@@ -35,8 +35,11 @@ namespace ArchivExplorer.Tests
                 main.Invoke(null, new object[] { new[] { "DocuWare/Verträge" } });
                 Environment.CurrentDirectory = folder;
                 Assert.True(shell.HasExited);
-                TestServer.Until(() => Explorers().Count == 2, 10);
-                Assert.Equal(new[] { "", " /n,/e,DocuWare/Verträge" }, Explorers().Select(c => c.Substring(c.IndexOf("explorer.exe") + 12)).OrderBy(a => a));
+                // A second shell, started while the first is still starting, ends by itself.
+                var expected = new[] { "", " /n,/e,DocuWare/Verträge" };
+                Func<string[]> shown = () => Explorers().Select(c => c.Substring(c.IndexOf("explorer.exe") + 12)).OrderBy(a => a).ToArray();
+                TestServer.Until(() => shown().SequenceEqual(expected), 10);
+                Assert.Equal(expected, shown());
             }
             finally
             {
