@@ -26,13 +26,13 @@ install -m 755 stubs/Opener/xdg-open out/shell/xdg-open
 
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-# Each test run gets its own HOME and Mono registry, so nothing is written outside it.
+# Each test run gets its own HOME and Mono registry, so nothing is written outside it; out/shell is on its PATH, as with start.sh.
 tmp=$(mktemp -d)
 trap 'rm -rf "$tmp"' EXIT
 passed=0; failed=0
 for t in out/*.Tests.dll; do
   log="$tmp/$(basename "$t").log"
-  ( cd out && HOME="$tmp/home" XDG_CONFIG_HOME="$tmp/home/.config" MONO_REGISTRY_PATH="$tmp/registry" MONO_IOMAP=all \
+  ( cd out && HOME="$tmp/home" XDG_CONFIG_HOME="$tmp/home/.config" MONO_REGISTRY_PATH="$tmp/registry" MONO_IOMAP=all PATH="$PWD/shell:$PATH" \
       timeout 1200 xvfb-run -a mono "$runner" "$(basename "$t")" -parallel none -noshadow ) 2>&1 | tee "$log" || true
   summary=$(grep -E 'Total: [0-9]+' "$log" | tail -1 || true)
   total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$summary")

@@ -203,13 +203,6 @@ internal class FileSaveHelper
     }
 
     [Localizable(false)]
-    internal static string AddExtensionToName(string name, string ext)
-    {
-        // Adds a dot only when missing: ("a", "pdf") and ("a", ".pdf") both give "a.pdf".
-        return string.Format(ext.StartsWith(".") ? "{0}{1}" : "{0}.{1}", name, ext);
-    }
-
-    [Localizable(false)]
     private FileInfo LastModifiedFileWithDefinedName(string fileNameWithoutExt)
     {
         var directory = new DirectoryInfo(_storeBasePath);

@@ -61,12 +61,11 @@ namespace ArchivExplorer.Tests
             Assert.Equal(3, Names(folder).Count(n => n.StartsWith("RE-")));
         }
 
-        /// <summary>Runs the verb and returns what the system's opener (the stand-in beside the tests in shell/) was asked to open.</summary>
+        /// <summary>Runs the verb and returns what the system's opener (the stand-in that build.sh puts on the PATH) was asked to open.</summary>
         private string Opened(string folder, string item, string verb)
         {
             string outbox = Path.Combine(Root, "opened"), list = Path.Combine(outbox, "opened.txt");
             Environment.SetEnvironmentVariable("OPENER_STANDIN_OUTBOX", outbox);
-            Environment.SetEnvironmentVariable("PATH", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "shell") + ":" + Environment.GetEnvironmentVariable("PATH"));
             int before = File.Exists(list) ? File.ReadAllLines(list).Length : 0;
             Host(() => { _shell.Execute((NSEFolder)_shell.Resolve(folder), Items(folder, item), verb); return 0; });
             TestServer.Until(() => File.ReadAllLines(list).Length > before, 10);

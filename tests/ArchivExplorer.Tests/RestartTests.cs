@@ -21,7 +21,6 @@ namespace ArchivExplorer.Tests
         public void RestartEndsTheShellSeesOneAgainAndOpensTheFolders()
         {
             string shellFolder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "shell");
-            Environment.SetEnvironmentVariable("PATH", shellFolder + ":" + Environment.GetEnvironmentVariable("PATH"));
             // The windows that Explorer opens show the registered extension.
             LogicNP.EZNamespaceExtensions.NSEFolder.RegisterExtension(typeof(Telmevio.ArchiveXplorer.ArchiveXplorerFolder));
             var shell = Process.Start(new ProcessStartInfo(Path.Combine(shellFolder, "explorer.exe")) { UseShellExecute = false });
