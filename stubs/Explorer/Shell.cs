@@ -26,6 +26,7 @@ namespace Explorer
                 Root = (NSEFolder)CreateRegistered(ClassId);
                 RootName = Root.GetNSETargetInfo()?.Name ?? (string)ns.OpenSubKey(clsid).GetValue(string.Empty);
             }
+            _places[Root] = RootName;
             NSEHost.Current = this;
         }
 
@@ -39,6 +40,9 @@ namespace Explorer
         public event Action<NSEFolder> Refreshing;
         public Func<NSEFolder, NSEItem[]> Selection { get; set; } = folder => new NSEItem[0];
         public Func<NSEItem, string> AskNewName { get; set; } = item => null;
+
+        /// <summary>Where each folder the shell has listed lies: its parent's place and its name, as the shell keeps a folder's parent chain.</summary>
+        private readonly Dictionary<NSEFolder, string> _places = new Dictionary<NSEFolder, string>();
 
         /// <summary>An instance of a registered class, loaded from the assembly its registration names.</summary>
         public static object CreateRegistered(string clsid)
@@ -61,8 +65,10 @@ namespace Explorer
 
         public List<NSEItem> Children(NSEFolder folder)
         {
-            var children = folder.GetChildren(new GetChildrenEventArgs(ChildrenType.NSE_CHILDRENTYPE_FOLDERS | ChildrenType.NSE_CHILDRENTYPE_NONFOLDERS, Window));
-            return children?.Cast<NSEItem>().ToList() ?? new List<NSEItem>();
+            var children = folder.GetChildren(new GetChildrenEventArgs(ChildrenType.NSE_CHILDRENTYPE_FOLDERS | ChildrenType.NSE_CHILDRENTYPE_NONFOLDERS, Window))?.Cast<NSEItem>().ToList() ?? new List<NSEItem>();
+            foreach (var child in children.OfType<NSEFolder>())
+                Place(folder, child);
+            return children;
         }
 
         /// <summary>The folder's columns, numbered as the shell numbers them.</summary>
@@ -99,9 +105,14 @@ namespace Explorer
                     .FirstOrDefault(c => c.GetDisplayName().Equals(segments[i], StringComparison.OrdinalIgnoreCase));
                 current = find(ChildrenType.NSE_CHILDRENTYPE_FOLDERS) ?? (i == segments.Count - 1 ? find(ChildrenType.NSE_CHILDRENTYPE_NONFOLDERS) : null)
                     ?? throw new DirectoryNotFoundException($"{segments[i]} is not in {folder.GetDisplayName()}");
+                if (current is NSEFolder found)
+                    Place(folder, found);
             }
             return current;
         }
+
+        /// <summary>Keeps where a folder listed in its parent lies.</summary>
+        private void Place(NSEFolder parent, NSEFolder child) => _places[child] = _places[parent] + "\\" + child.GetDisplayName();
 
         public ShellMenu Menu(NSEFolder folder, NSEItem[] children)
         {
@@ -136,7 +147,7 @@ namespace Explorer
         public void Open(NSEFolder folder, NSEItem[] children)
         {
             if (children.Length == 1 && children[0] is NSEFolder target)
-                Browse(target.GetDisplayNameEx(DisplayNameFlags.ForParsing), Window, BrowseFlags.NSE_BROWSE_FLAG_DEFAULT);
+                Explore(target, Window);
             else
                 folder.OnOpen(new ExecuteMenuitemsEventArgs(children, new ShellMenuItem { Verb = "open" }, Window));
         }
@@ -223,6 +234,7 @@ namespace Explorer
         }
 
         public void Browse(string path, IntPtr hWnd, BrowseFlags flags) => Browsing?.Invoke(path, flags);
+        public void Explore(NSEFolder folder, IntPtr hWnd) => Browse(_places[folder], hWnd, BrowseFlags.NSE_BROWSE_FLAG_DEFAULT);
         public void AddChild(NSEFolder folder, NSEItem item) => Refreshing?.Invoke(folder);
         public void Refresh(NSEFolder folder) => Refreshing?.Invoke(folder);
         public void Select(NSEItem item, ItemSelectionCommand command)

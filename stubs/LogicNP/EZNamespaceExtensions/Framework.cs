@@ -18,6 +18,8 @@ namespace LogicNP.EZNamespaceExtensions
     public interface INSEHost
     {
         void Browse(string path, IntPtr hWnd, BrowseFlags flags);
+        /// <summary>Browses into a folder the shell has listed, where the shell keeps it.</summary>
+        void Explore(NSEFolder folder, IntPtr hWnd);
         void AddChild(NSEFolder folder, NSEItem item);
         void Refresh(NSEFolder folder);
         void Select(NSEItem item, ItemSelectionCommand command);
@@ -98,7 +100,7 @@ namespace LogicNP.EZNamespaceExtensions
             switch (e.MenuItem.Verb)
             {
                 case "Explore":
-                    host?.Browse(HostPath.Of(target), e.HWnd, BrowseFlags.NSE_BROWSE_FLAG_DEFAULT);
+                    host?.Explore(target, e.HWnd);
                     break;
                 case "copy":
                     var copy = new GetDataObjectEventArgs(e.Children);
@@ -179,12 +181,6 @@ namespace LogicNP.EZNamespaceExtensions
             using (var key = Registry.LocalMachine.OpenSubKey(Approved, true))
                 key?.DeleteValue(clsid, false);
         }
-    }
-
-    /// <summary>Where a folder stands for the host: its parsing name.</summary>
-    internal static class HostPath
-    {
-        public static string Of(NSEItem item) => item.GetDisplayNameEx(DisplayNameFlags.ForParsing);
     }
 
     public class NSETargetInfo
