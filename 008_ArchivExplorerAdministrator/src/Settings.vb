@@ -87,7 +87,7 @@ Public Class Settings
                 ' cause as the inner exception.
                 Try
                     node = xmlDocument.DocumentElement.SelectSingleNode("/configuration")
-                    node.AppendChild(xmlDocument.CreateElement("appSettings"))
+                    If node.SelectSingleNode("appSettings") Is Nothing Then node.AppendChild(xmlDocument.CreateElement("appSettings"))
                     node = xmlDocument.DocumentElement.SelectSingleNode("/configuration/appSettings")
                     node.AppendChild(xmlDocument.CreateElement(config))
                     node = xmlDocument.DocumentElement.SelectSingleNode("/configuration/appSettings/" & config)

@@ -106,7 +106,8 @@ Public Class fDetails
             Else
                 MessageBox.Show("Fehler bei der DocuWare Verbindung: " & ex.Message, "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
-            fMain.myConfs.Add(fMain.CurrentConf)
+            ' An edited configuration was taken from the list and goes back; a new one has none.
+            If fMain.CurrentConf IsNot Nothing Then fMain.myConfs.Add(fMain.CurrentConf)
             ' Closed once the dialog runs: a form disposed inside its own Load ends the program under Mono.
             BeginInvoke(New MethodInvoker(AddressOf Close))
         End Try
@@ -427,6 +428,7 @@ Public Class fDetails
         _ColumnViewDBType.Items.Clear()
         _Dialogs.Items.Clear()
         _DialogGUID.Items.Clear()
+        _SearchDialogs.Items.Clear()
         _SearchDialogGUID.Items.Clear()
         _IDialogs.Items.Clear()
         _IDialogGUID.Items.Clear()
@@ -1048,6 +1050,7 @@ Public Class fDetails
             myCabinet = Nothing
         Catch ex As Exception
             Debug.WriteLine(ex.Message)
+            MessageBox.Show(ex.Message, "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             _btnSet.Enabled = True
         End Try

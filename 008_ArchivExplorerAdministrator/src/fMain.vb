@@ -104,7 +104,7 @@ Public Class fMain
             End If
         End If
 
-        If bUnreged = False And _ButtonReg.Enabled And _Configs.Items.Count > 1 Then
+        If bUnreged = False And _ButtonReg.Enabled And _Configs.Items.Count > 0 Then
             If isoLang = 1 Then
                 res = MessageBox.Show("You have not registered the Extension and the new drive will not show up." & vbCrLf & "Do you want to register it now?", "Save settings", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             Else
@@ -264,12 +264,12 @@ Public Class fMain
         Try
             Dim regkey As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Shell Extensions\Approved", False)
             If (Not (regkey Is Nothing)) Then
-                If regkey.GetValue("{0C83238F-AE09-4467-89C1-5280BDD0A319}").ToString <> "" Then
+                Dim approved As String = regkey.GetValue("{0C83238F-AE09-4467-89C1-5280BDD0A319}", "").ToString
+                regkey.Close()
+                If approved <> "" Then
                     _ButtonReg.Enabled = False
                     _ButtonUnReg.Enabled = True
                     Return
-                Else
-                    regkey = Nothing
                 End If
             End If
         Catch ex As Exception
@@ -283,7 +283,7 @@ Public Class fMain
             Dim CentralConfig As String = ""
             Dim regkey As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\ArchivExplorer", False)
             If (Not (regkey Is Nothing)) Then
-                CentralConfig = regkey.GetValue("CENTRALCONFIGFILE").ToString
+                CentralConfig = regkey.GetValue("CENTRALCONFIGFILE", "").ToString
                 regkey.Close()
             End If
             If CentralConfig = "" Then
@@ -532,7 +532,8 @@ Public Class fMain
             Dim cText As String
             cText = _Configs.SelectedItem.ToString()
             If cText <> "" Then
-                ConnectDW()
+                ' A copy needs no connection; an edit without one would show another server's cabinets or none.
+                If Not ConnectDW() AndAlso Not showCopy Then Return
                 If showCopy Then
                     CopyEntry(cText)
                 Else
@@ -668,6 +669,8 @@ Public Class fMain
 
             If Is64Bit() Then
                 regFile = s_Path & "ArchivExplorerReg64.exe"
+                ' doReg registers the 32-bit extension on a 64-bit system too.
+                Shell("""" & s_Path & "ArchivExplorerReg32.exe"" -u """ & sDll & """ """ & sTarget & """", AppWinStyle.MinimizedFocus, False)
             Else
                 regFile = s_Path & "ArchivExplorerReg32.exe"
             End If
@@ -896,7 +899,7 @@ Public Class fMain
         DoEnd()
     End Sub
     Private Sub DoEnd()
-        If bUnreged = False And _ButtonReg.Enabled And _Configs.Items.Count > 1 Then
+        If bUnreged = False And _ButtonReg.Enabled And _Configs.Items.Count > 0 Then
             Dim res As DialogResult
             If isoLang = 1 Then
                 res = MessageBox.Show("You have not registered the Extension and the new drive will not show up." & vbCrLf & "Do you want to register it now?", "Save settings", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
@@ -1135,13 +1138,16 @@ Public Class fMain
         End If
 
         CentralConfig = InputBox(sMsg, sTitle, CentralConfig)
+        ' Cancel gives "", which would erase the central path.
+        If CentralConfig = "" Then Return
         SetCentralConfig(CentralConfig)
         CheckCentralConfig()
     End Sub
 
     Public Function BuildPlatformUri(ByVal uriString As String) As Uri
         Dim parsedUri As Uri
-        Dim isnew = Uri.TryCreate(uriString, UriKind.Absolute, parsedUri)
+        ' "host:port" parses with the host as scheme and no host; it is read as an http address.
+        Dim isnew = (Uri.TryCreate(uriString, UriKind.Absolute, parsedUri) AndAlso parsedUri.Host <> "") OrElse Uri.TryCreate("http://" & uriString, UriKind.Absolute, parsedUri)
         If Not isnew Then
             Dim builder = New UriBuilder("http", uriString)
             builder.Path = "/DocuWare/Platform/"

@@ -27,7 +27,8 @@ Public Class fURL
         'Bei Server melden
         Dim sbUrl As New StringBuilder
 
-        sbUrl.Append("http://")
+        ' A login in the URL goes over HTTPS, unless the server is given with its scheme.
+        If Not _Server.Text.Contains("://") Then sbUrl.Append(If(fMain._UseWinAuth.Checked, "http://", "https://"))
         sbUrl.Append(_Server.Text)
         sbUrl.Append("/")
         sbUrl.Append("DWWebClient") 'DocuColor oder DWWebClient
@@ -41,8 +42,8 @@ Public Class fURL
         sbUrl.Append("&rl=" & _RLID.Text)
 
         If fMain._UseWinAuth.Checked = False Then
-            Dim sLogin As String = "User=" & fMain._User.Text & "\nPwd=" & fMain._Pass.Text
-            sLogin = Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(sLogin))
+            Dim sLogin As String = "User=" & fMain._User.Text & vbLf & "Pwd=" & fMain._Pass.Text
+            sLogin = Uri.EscapeDataString(Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(sLogin)))
             sbUrl.Append("&lc=" & sLogin)
         End If
 

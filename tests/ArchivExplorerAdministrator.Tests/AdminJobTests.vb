@@ -37,8 +37,11 @@ Public Class AdminJobTests
         Drive(Sub() main._ButtonAdd.PerformClick(),
               Sub(f)
                   Dim d = DirectCast(f, fDetails)
+                  d._Archiv.SelectedItem = "Verträge"
+                  d._ButtonSelect.PerformClick()
                   d._Archiv.SelectedItem = "Rechnungen"
                   d._ButtonSelect.PerformClick()
+                  Assert.Equal(d._SearchDialogGUID.Items.Count, d._SearchDialogs.Items.Count)
                   d._Name.Text = "Invoices"
                   Pick(d, "Firma") : d._ButtonAdd.PerformClick()
                   Pick(d, "Dokumentart") : d._ButtonAdd.PerformClick()
@@ -119,10 +122,17 @@ Public Class AdminJobTests
         Dim main = ShowMain()
         Directory.Delete(Path.Combine(ServerRoot, "dwserver"), True)
         main._Configs.SelectedItem = "Invoices"
-        Dim texts = Drive(Sub() main._ButtonConfig.PerformClick())
-        Assert.StartsWith("Error connecting to DocuWare: ", texts.Last())
+        ' Without a connection the editor does not open.
+        Dim texts = Drive(Sub() main._ButtonConfig.PerformClick(), Sub(f) Assert.Fail("opened " & f.Name))
+        Assert.DoesNotContain(texts, Function(t) t.StartsWith("Error connecting to DocuWare: "))
         Assert.True(main.Visible)
         Assert.Equal({"Invoices"}, main._Configs.Items.Cast(Of String).ToArray())
+        ' A new configuration whose editor cannot load leaves nothing in the list.
+        fMain.serviceCon = Nothing
+        fMain.CurrentConf = Nothing
+        texts = Drive(Sub() Global.ArchivExplorerAdministrator.My.MyProject.Forms.fDetails.ShowDialog())
+        Assert.StartsWith("Error connecting to DocuWare: ", texts.Single())
+        Assert.Equal({"Invoices"}, fMain.myConfs.Cast(Of fMain.myConfig).Select(Function(c) c.Name).ToArray())
     End Sub
 
     <Fact>
@@ -219,6 +229,10 @@ Public Class AdminJobTests
         Assert.Equal(central, Registry.LocalMachine.OpenSubKey("SOFTWARE\ArchivExplorer").GetValue("CENTRALCONFIGFILE"))
         Assert.True(main.ZentraleEinstellungToolStripMenuItem.Checked)
         Assert.Equal("Invoices", New Settings().GetSetting("SETTINGS"))
+        ' Cancel keeps the path.
+        Drive(Sub() main.SetCentralConfigToolStripMenuItem.PerformClick(),
+              Sub(f) f.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick())
+        Assert.Equal(central, Registry.LocalMachine.OpenSubKey("SOFTWARE\ArchivExplorer").GetValue("CENTRALCONFIGFILE"))
         Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\ArchivExplorer")
     End Sub
 
@@ -248,7 +262,7 @@ Public Class AdminJobTests
 
     <Theory>
     <InlineData(True, "http://web/DWWebClient/NTLM/Integration.aspx?i=int1&p=V&rl=RL1")>
-    <InlineData(False, "http://web/DWWebClient/Integration.aspx?i=int1&p=V&rl=RL1&lc=VXNlcj1hZG1pblxuUHdkPWFkbWlu")>
+    <InlineData(False, "https://web/DWWebClient/Integration.aspx?i=int1&p=V&rl=RL1&lc=VXNlcj1hZG1pbgpQd2Q9YWRtaW4%3D")>
     Public Sub UrlBuilderWritesTheIntegrationUrlIntoTheDetails(windowsAuthentication As Boolean, url As String)
         Connected()
         Dim main = ShowMain()

@@ -19,6 +19,7 @@ Public Class SettingsRulesTests
     <Theory>
     <InlineData("dwserver", "http://dwserver/DocuWare/Platform/")>
     <InlineData("https://dwserver:8443/any/path", "https://dwserver:8443/DocuWare/Platform/")>
+    <InlineData("dwserver:8080", "http://dwserver:8080/DocuWare/Platform/")>
     <InlineData("http://dwserver/DocuWare/Platform/", "http://dwserver/DocuWare/Platform/")>
     Public Sub BuildPlatformUriPointsAtThePlatform(server As String, expected As String)
         Assert.Equal(expected, ShowMain().BuildPlatformUri(server).ToString())
