@@ -674,12 +674,14 @@ namespace Telmevio.ArchiveXplorer
             catch (Exception ex)
             {
                 // A missing file association is detected from the exception text in German or
-                // English, and the Open With dialog is shown instead. Other errors are swallowed.
+                // English, and the Open With dialog is shown instead. Other errors are shown.
                 if (ex.Message.ToLower().Contains("keine anwendung zugeordnet") || ex.Message.ToLower().Contains("default application assigned"))
                 {
                     // Keine Standardanwendung, nachfragen, womit die Datei geöffnet werden soll
                     Process.Start("rundll32.exe", @"shell32.dll, OpenAs_RunDLL " + fileToOpen);
                 }
+                else
+                    MessageBox.Show(ex.Message);
             }
         }
 
@@ -1474,11 +1476,11 @@ namespace Telmevio.ArchiveXplorer
                     string folderName = "";
                     if (FullPath.Length > 0)
                     {
-                        if (profileName.StartsWith(FullPath.TrimStart("\\".ToCharArray())))
+                        if (profileName.StartsWith(FullPath.TrimStart("\\".ToCharArray()) + "\\"))
                         {
                             // The current group prefix is removed. Example: in "\Grp", config
                             // "Grp\Sub\Cab" leaves "Sub\Cab", so "Sub" is shown as a group.
-                            folderName = profileName.Replace(FullPath.TrimStart("\\".ToCharArray()), "");
+                            folderName = profileName.Substring(FullPath.TrimStart("\\".ToCharArray()).Length);
                             folderName = folderName.TrimStart("\\".ToCharArray());
                         }
                         else
@@ -1621,7 +1623,7 @@ namespace Telmevio.ArchiveXplorer
                     {
                         // An existing document name is resolved normally. Quick search only covers
                         // new names typed in a save dialog.
-                        if (!items.Cast<ArchiveXplorerItem>().Any(item => String.Equals(item.DisplayName, e.DisplayName, StringComparison.InvariantCultureIgnoreCase)))
+                        if (items.Cast<ArchiveXplorerItem>().Any(item => String.Equals(item.DisplayName, e.DisplayName, StringComparison.InvariantCultureIgnoreCase)))
                             isQuickSearch = false;
                     }
                 }
@@ -1732,6 +1734,7 @@ namespace Telmevio.ArchiveXplorer
             catch (Exception ex)
             {
                 Log.Debug(ex.Message);
+                MessageBox.Show(ex.Message);
             }
         }
 
@@ -1980,6 +1983,8 @@ namespace Telmevio.ArchiveXplorer
             catch (Exception ex)
             {
                 Log.Error(ex.Message, ex);
+                // DragDrop shows the error and hands it to the drop source.
+                throw;
             }
             finally
             {

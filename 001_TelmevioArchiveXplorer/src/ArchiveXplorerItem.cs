@@ -459,7 +459,7 @@ public class ArchiveXplorerItem : NSEItem
                     return -1;
                 return date1.CompareTo(date2);
 			}
-		    return GetDataValue(field.DatabaseName).CompareTo(archiveXplorerItem.GetDataValue(field.DatabaseName));
+		    return string.Compare(GetDataValue(field.DatabaseName), archiveXplorerItem.GetDataValue(field.DatabaseName));
 		}
 		var standardShift = CurrentProfile.Columns.Count + 3;
 		if (column.Index == standardShift)
@@ -474,7 +474,7 @@ public class ArchiveXplorerItem : NSEItem
 		}
 		if (column.Index == standardShift + 1)
 		{
-		    return GetDataValue("DW_MU").CompareTo(archiveXplorerItem.GetDataValue("DW_MU"));
+		    return string.Compare(GetDataValue("DW_MU"), archiveXplorerItem.GetDataValue("DW_MU"));
 		}
 		if (column.Index == standardShift + 2)
 		{
@@ -488,12 +488,11 @@ public class ArchiveXplorerItem : NSEItem
 		}
 		if (column.Index == standardShift + 3)
 		{
-		    return GetDataValue("DW_SU").CompareTo(archiveXplorerItem.GetDataValue("DW_SU"));
+		    return string.Compare(GetDataValue("DW_SU"), archiveXplorerItem.GetDataValue("DW_SU"));
 		}
-		// Standard column + 4 orders by virtual path, though the value shown in that column is
-		// DW_VN.
+		// Standard column + 4 shows DW_VN and orders by it.
 		if (column.Index == standardShift + 4)
-			return VirtualPath.CompareTo(archiveXplorerItem.VirtualPath);
+			return string.Compare(GetDataValue("DW_VN"), archiveXplorerItem.GetDataValue("DW_VN"));
 		return 0;
 	}
 

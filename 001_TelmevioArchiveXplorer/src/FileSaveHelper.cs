@@ -122,12 +122,15 @@ internal class FileSaveHelper
                     pathList.Add(path);
             }
 
-            // Paths found in both passes are added twice; the later pass finds the file gone and
-            // only logs it.
+            // Paths found in both passes are stored once.
             emptyResultCount++;
         }
 
-        foreach (var tempPath in pathList)
+        // A file written before the first poll, or in the moment after the last, is stored as it is.
+        if (pathList.Count == 0 && File.Exists(path))
+            pathList.Add(path);
+
+        foreach (var tempPath in pathList.Distinct())
         {
             if (File.Exists(tempPath))
             {
@@ -154,8 +157,8 @@ internal class FileSaveHelper
                 {
                     //after store dialog it is possible to store to a different node
                     _storeBasePath = WatchDog.WatchDog.Observer.GetStorePath(_folder.configName, _documentId, false);
-                    File.Copy(tempPath, Path.Combine(_storeBasePath, _filename), true);
-                    WatchDog.WatchDog.Observer.CreateSyncFile(Path.Combine(_storeBasePath, _filename), profile.FileCabinetGuid, null, _documentId);
+                    File.Copy(tempPath, Path.Combine(_storeBasePath, Path.GetFileName(tempPath)), true);
+                    WatchDog.WatchDog.Observer.CreateSyncFile(Path.Combine(_storeBasePath, Path.GetFileName(tempPath)), profile.FileCabinetGuid, null, _documentId);
                     ArchiveXplorerFolder.AddRecentLocation(_folder.FullPath, profile.MaximumRecentLocations);
                 }
 

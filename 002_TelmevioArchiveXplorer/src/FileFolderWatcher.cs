@@ -25,10 +25,9 @@ namespace Telmevio.ArchiveXplorer
         private bool _enabled;
         private bool _includeSubdirectories;
         /// <summary>
-        /// One source for the object's whole life: once cancelled it stays cancelled, so a later
-        /// start or restart gets an already-cancelled token and its threads exit at once.
+        /// A new source for each start, so that a restart's threads run until the next stop.
         /// </summary>
-        private readonly CancellationTokenSource _cancellationTokenSource = new CancellationTokenSource();
+        private CancellationTokenSource _cancellationTokenSource = new CancellationTokenSource();
         private NotifyFilters _notifyFilter;
         private List<WatcherInfo> _files;
 
@@ -111,8 +110,7 @@ namespace Telmevio.ArchiveXplorer
         
         private void StartRaisingEvents()
         {
-            // Taken from the shared source, so it is already cancelled if events were stopped
-            // before.
+            _cancellationTokenSource = new CancellationTokenSource();
             _cancellationToken = _cancellationTokenSource.Token;
 
             _createdFiles = new ConcurrentDictionary<string, string>();
@@ -141,9 +139,10 @@ namespace Telmevio.ArchiveXplorer
         private void StopRaisingEvents()
         {
             _cancellationTokenSource.Cancel();
-            // Only the notification thread is joined; the scanning thread may still be mid-pass
-            // when this returns.
-            _notificationThread.Join(10000);
+            // Both threads are joined, so a restart's threads do not run beside the old ones. A
+            // watcher never enabled has none.
+            _checkFilesThread?.Join(10000);
+            _notificationThread?.Join(10000);
         }
 
         private void Restart()
@@ -180,9 +179,8 @@ namespace Telmevio.ArchiveXplorer
             
             foreach (var axSyncrFile in axSyncrFiles)
             {
-                // The whole file text is used as the document path, so trailing whitespace or a
-                // newline makes the existence check fail and the marker gets deleted.
-                var content = File.ReadAllText(axSyncrFile);
+                // The file text, without surrounding whitespace, is the document path.
+                var content = File.ReadAllText(axSyncrFile).Trim();
 
                 if (File.Exists(content))
                 {
@@ -227,49 +225,56 @@ namespace Telmevio.ArchiveXplorer
             while (!_cancellationToken.IsCancellationRequested)
             {
                 Thread.Sleep(500);
-                RefreshRelevantFiles();
-
-                var filesForDeletion = new List<WatcherInfo>();
-
-                foreach (var file in _files)
+                try
                 {
-                    var fileInfo = new FileInfo(file.FullName);
+                    RefreshRelevantFiles();
 
-                    if (!fileInfo.Exists)
+                    var filesForDeletion = new List<WatcherInfo>();
+
+                    foreach (var file in _files)
                     {
-                        filesForDeletion.Add(file);
-                        continue;
-                    }
+                        var fileInfo = new FileInfo(file.FullName);
 
-                    bool hasChanged = false;
-
-                    // Size is checked first; the write time is only compared if the size is
-                    // unchanged or not watched.
-                    if (_notifyFilter.HasFlag(NotifyFilters.Size))
-                        hasChanged = fileInfo.Length != file.Length;
-
-                    if (!hasChanged && _notifyFilter.HasFlag(NotifyFilters.LastWrite))
-                        hasChanged = fileInfo.LastWriteTime > file.LastWriteTime;
-
-                    if (hasChanged)
-                    {
-                        // Only the first pending change is queued; the snapshot is updated then,
-                        // so changes made before the notification thread drains the entry are
-                        // folded into one event.
-                        if (!_changedFiles.ContainsKey(file.FullName))
+                        if (!fileInfo.Exists)
                         {
-                            file.Refresh();
-                            _changedFiles.TryAdd(file.FullName, file.FullName);
+                            filesForDeletion.Add(file);
+                            continue;
                         }
+
+                        bool hasChanged = false;
+
+                        // Size is checked first; the write time is only compared if the size is
+                        // unchanged or not watched.
+                        if (_notifyFilter.HasFlag(NotifyFilters.Size))
+                            hasChanged = fileInfo.Length != file.Length;
+
+                        if (!hasChanged && _notifyFilter.HasFlag(NotifyFilters.LastWrite))
+                            hasChanged = fileInfo.LastWriteTime > file.LastWriteTime;
+
+                        if (hasChanged)
+                        {
+                            // Only the first pending change is queued; the snapshot is updated then,
+                            // so changes made before the notification thread drains the entry are
+                            // folded into one event.
+                            if (!_changedFiles.ContainsKey(file.FullName))
+                            {
+                                file.Refresh();
+                                _changedFiles.TryAdd(file.FullName, file.FullName);
+                            }
+                        }
+
+                        if (_cancellationTokenSource.IsCancellationRequested)
+                            break;
                     }
 
-                    if (_cancellationTokenSource.IsCancellationRequested)
-                        break;
+                    // Done after the loop because DeleteReSyncFile removes from the list being
+                    // enumerated.
+                    filesForDeletion.ForEach(DeleteReSyncFile);
                 }
-
-                // Done after the loop because DeleteReSyncFile removes from the list being
-                // enumerated.
-                filesForDeletion.ForEach(DeleteReSyncFile);
+                // A marker still being written, or any other file error, is tried again on the next pass.
+                catch (Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
+                {
+                }
             }
         }
         

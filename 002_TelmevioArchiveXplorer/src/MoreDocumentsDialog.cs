@@ -12,8 +12,8 @@ namespace Telmevio.ArchiveXplorer
     private System.ComponentModel.IContainer components = null;
     private NumericUpDown numberOfDocuments;
     /// <summary>
-    /// 0 stands for all documents, and negative values are stored as 0. Because Maximum is
-    /// decimal.MaxValue, a value above Int32.MaxValue makes the getter throw OverflowException.
+    /// 0 stands for all documents, and negative values are stored as 0. Maximum is Int32.MaxValue,
+    /// so every value fits.
     /// </summary>
     public int DocumentCount
     {
@@ -31,7 +31,7 @@ namespace Telmevio.ArchiveXplorer
     {
       InitializeComponent();
       numberOfDocuments.Minimum = 0;
-      numberOfDocuments.Maximum = decimal.MaxValue;
+      numberOfDocuments.Maximum = int.MaxValue;
     }
 
     private void btnShowMore_Click(object sender, EventArgs e)

@@ -9,8 +9,7 @@ namespace Telmevio.ArchiveXplorer
         {
             if (ReferenceEquals(x, y)) return true;
             if (x == null || y == null) return false;
-            // Case-insensitive, but the hash below is case-sensitive, so two names differing only
-            // in case can land in different hash buckets and not be matched.
+            // Case-insensitive, as the hash below.
             return x.FullName.Equals(y.FullName, StringComparison.InvariantCultureIgnoreCase);
 
         }
@@ -20,7 +19,7 @@ namespace Telmevio.ArchiveXplorer
             if (fi == null)
                 return 0;
 
-            int hashProductName = fi.FullName == null ? 0 : fi.FullName.GetHashCode();
+            int hashProductName = fi.FullName == null ? 0 : StringComparer.InvariantCultureIgnoreCase.GetHashCode(fi.FullName);
 
             return hashProductName;
         }

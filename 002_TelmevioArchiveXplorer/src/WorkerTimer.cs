@@ -25,13 +25,13 @@ namespace Telmevio.ArchiveXplorer
 
         public void Stop()
         {
-            // Only pauses the timer; the Timer itself is never released.
+            // Only pauses the timer; Dispose releases it.
             _timer.Change(Timeout.Infinite, Timeout.Infinite);
         }
 
         public void Dispose()
         {
-            _timer.Change(Timeout.Infinite, Timeout.Infinite);
+            _timer.Dispose();
         }
     }
 }

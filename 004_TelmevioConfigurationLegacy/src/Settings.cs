@@ -59,9 +59,9 @@ namespace Telmevio.Configuration.Legacy
 
                 if (regkey != null)
                 {
-                    // Throws if the key exists but has no CENTRALCONFIGFILE value. The catch below
-                    // then swallows it, and setup goes on with the local file.
-                    centralPath = regkey.GetValue("CENTRALCONFIGFILE").ToString();
+                    // A key without a CENTRALCONFIGFILE value gives "", and setup goes on with the
+                    // local file.
+                    centralPath = regkey.GetValue("CENTRALCONFIGFILE", "").ToString();
                     regkey.Close();
                 }
                 if (!string.IsNullOrWhiteSpace(centralPath))
@@ -87,11 +87,12 @@ namespace Telmevio.Configuration.Legacy
         public string GetSetting(string key, string config = "General")
         {
             // The document is loaded once and cached. Save and delete reset the cache to null, so
-            // the next read reloads the file from disk.
+            // the next read reloads the file from disk; a load that fails caches nothing.
             if (xml == null)
             {
-                xml = new XmlDocument();                
-                xml.Load(_configFileName);
+                var loaded = new XmlDocument();
+                loaded.Load(_configFileName);
+                xml = loaded;
             }
             if (string.IsNullOrWhiteSpace(config))
                 config = "General";
@@ -139,7 +140,8 @@ namespace Telmevio.Configuration.Legacy
                     try
                     {
                         configElement = xml.DocumentElement.SelectSingleNode("/configuration");
-                        configElement.AppendChild(xml.CreateElement("appSettings"));
+                        if (configElement.SelectSingleNode("appSettings") == null)
+                            configElement.AppendChild(xml.CreateElement("appSettings"));
                         configElement = xml.DocumentElement.SelectSingleNode("/configuration/appSettings");
                         configElement.AppendChild(xml.CreateElement(config));
                         configElement = xml.DocumentElement.SelectSingleNode($"/configuration/appSettings/{config}");

@@ -212,12 +212,13 @@ namespace Explorer
         /// Another program's Save dialog on the folder: the dialog asks the folder where files go,
         /// reports OK with the typed name, and the program writes its file there.
         /// </summary>
-        public void SaveDialog(NSEFolder folder, string source)
+        public void SaveDialog(NSEFolder folder, string source, string typed = null)
         {
             HostType = CommonDialogType.NSE_COMMONDIALOGTYPE_SAVE;
             string name = Path.GetFileName(source);
             string directory = folder.GetDisplayNameEx(DisplayNameFlags.NSE_DISPLAYNAME_FILESYSPATH);
-            folder.OnCommonDialogOKButtonClicked(new CommonDialogOKButtonClickedEventArgs(name));
+            // The name may be typed without the extension that the program then adds.
+            folder.OnCommonDialogOKButtonClicked(new CommonDialogOKButtonClickedEventArgs(typed ?? name));
             // The program writes its file once the dialog has closed.
             System.Threading.Thread.Sleep(500);
             File.Copy(source, Path.Combine(directory, name), true);

@@ -269,24 +269,44 @@ namespace ArchivExplorer.Tests
             // need not be this test's; with a plain context the helper reports from the thread pool.
             var context = SynchronizationContext.Current;
             SynchronizationContext.SetSynchronizationContext(new SynchronizationContext());
-            // A name without extension is found as it is. The extension takes one OK in two seconds.
-            foreach (string letter in new[] { Path.Combine(Root, "Brief.txt"), Path.Combine(Root, "Notiz") })
+            // A name without extension is found as it is, or with the extension the program adds; a file
+            // the program has written before the helper looks is taken too. The extension takes one OK in two seconds.
+            foreach (var (letter, typed) in new[] { ("Brief.txt", null), ("Notiz", null), ("Notiz2.txt", "Notiz2"), ("Vorab.txt", "") })
             {
                 Thread.Sleep(2100);
-                File.WriteAllText(letter, "Brief");
+                File.WriteAllText(Path.Combine(Root, letter), "Brief");
+                if (typed == "")
+                {
+                    // Copied with its own, older time, as a program may save.
+                    string early = Path.Combine(folder.GetDisplayNameEx(DisplayNameFlags.NSE_DISPLAYNAME_FILESYSPATH), letter);
+                    File.Copy(Path.Combine(Root, letter), early);
+                    File.SetLastWriteTime(early, DateTime.Now.AddMinutes(-1));
+                }
                 Run(() =>
                 {
                     // The helper stores in the background and reports through the window's message loop.
                     int shown = UiDriver.MessagesShown;
-                    _shell.SaveDialog(folder, letter);
+                    _shell.SaveDialog(folder, Path.Combine(Root, letter), typed == "" ? null : typed);
                     for (var until = DateTime.Now.AddSeconds(30); UiDriver.MessagesShown == shown && DateTime.Now < until; Thread.Sleep(50))
                         Application.DoEvents();
                 });
             }
             SynchronizationContext.SetSynchronizationContext(context);
-            Assert.Equal(new[] { "The file was stored in the archive.", "The file was stored in the archive." }, _messages.Where(m => m.Contains("archive")));
+            Assert.Equal(Enumerable.Repeat("The file was stored in the archive.", 4), _messages.Where(m => m.Contains("archive")));
             Assert.Equal(("Weber AG", "7"), (Value(Stored("Brief"), "COMPANY"), Value(Stored("Brief"), "RATE")));
             Assert.NotNull(Stored("Notiz"));
+            Assert.NotNull(Stored("Vorab"));
+            // The local copy keeps the extension the program gave the file.
+            string local = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData);
+            Assert.Equal(new[] { "Notiz2.txt", "Notiz2.txt.sync" }, Directory.GetFiles(local, "Notiz2*", SearchOption.AllDirectories).Select(Path.GetFileName).OrderBy(n => n));
+            // In a Save dialog a new name stands for a document still to be stored, an existing one for itself.
+            using (var window = new Form { Text = "Speichern unter" })
+            {
+                window.Show();
+                var typedName = (ArchiveXplorerItem)Host(() => folder.GetChildFromDisplayName(new GetChildFromDisplayNameEventArgs("Neu.pdf", false, window.Handle)));
+                var existing = (ArchiveXplorerItem)Host(() => folder.GetChildFromDisplayName(new GetChildFromDisplayNameEventArgs("RE-1006.pdf", false, window.Handle)));
+                Assert.Equal((0, true), (typedName?.DocId, existing?.DocId > 0));
+            }
         }
     }
 }

@@ -40,6 +40,10 @@ namespace ArchivExplorer.Tests
             Assert.Equal((12L, true, "a"), (item.FileSize, item.IsCheckedOut, item.GetDataValue("note")));
             Assert.Null(item.GetDataValue("MISSING"));
             Assert.Throws<FormatException>(() => new ArchiveXplorerItem(@"\x", 1, "Verträge", "Verträge", "DW_SZ|many|"));
+            // A column sorts items that lack its field first.
+            var withAmount = new ArchiveXplorerItem(@"\Rechnungen\Eingang\1.pdf", 1, @"Rechnungen\Eingang", @"Rechnungen\Eingang", "AMOUNT|5|");
+            var without = new ArchiveXplorerItem(@"\Rechnungen\Eingang\2.pdf", 2, @"Rechnungen\Eingang", @"Rechnungen\Eingang", "DW_SZ|1|");
+            Assert.True(without.CompareTo(withAmount, new LogicNP.EZNamespaceExtensions.ShellColumn("Betrag") { Index = 4 }) < 0);
         }
 
         [Theory]
