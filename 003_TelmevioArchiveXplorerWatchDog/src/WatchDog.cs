@@ -178,6 +178,9 @@ namespace Telmevio.ArchiveXplorer.WatchDog
         return;
 
       _observedPath = GetBasePath();
+      // A Stop cancelled the last source; the new watcher and its cleanup task get a fresh one.
+      _cancellationTokenSource = new CancellationTokenSource();
+      _cancellationToken = _cancellationTokenSource.Token;
       _watcherThreadStarted = true;
       _watcherThread = new Thread(WatcherThread);
       _watcherThread.Name = "AXFS WatchDog";
@@ -672,15 +675,24 @@ namespace Telmevio.ArchiveXplorer.WatchDog
           }
           else
           {
-            DmsLogin();
+            try
+            {
+              DmsLogin();
 
-            _Log.DebugFormat("FileUnused: {0}" , item.FullPath);
+              _Log.DebugFormat("FileUnused: {0}" , item.FullPath);
 
-            _Log.DebugFormat("UnlockDocument FC: {0}   ID: {1}" , item.Document.FileCabinetGuid ,
-                             item.Document.DocumentId);
-            // The unlock comes before the file is deleted; a throwing unlock ends the task,
-            // because nothing here catches it.
-            DmsProxy.UnlockDocument(item.Document.FileCabinetGuid, item.Document.DocumentId);
+              _Log.DebugFormat("UnlockDocument FC: {0}   ID: {1}" , item.Document.FileCabinetGuid ,
+                               item.Document.DocumentId);
+              // The unlock comes before the file is deleted; a failed unlock keeps the file for
+              // the next pass.
+              DmsProxy.UnlockDocument(item.Document.FileCabinetGuid, item.Document.DocumentId);
+            }
+            catch (Exception ex)
+            {
+              _Log.Error(ex.Message, ex);
+              lockedFiles.Add(item);
+              continue;
+            }
 
             try
             {
@@ -863,50 +875,57 @@ namespace Telmevio.ArchiveXplorer.WatchDog
 
       _Log.Debug("Loading sync-file");
 
-      using ( Stream syncFile = OpenSyncFile( syncFileName ) )
+      try
       {
-        // This exception is thrown on a file-watcher thread and is not caught here.
-        if ( syncFile == null ) throw new Exception("Cannot open sync file");
-
-        XElement xe = XElement.Load(syncFile);
-
-        #region Document locking
-
-        // Dokument is locked, find it's document id
-        _Log.Debug("Check if document is in use");
-        // Only a document that is open in an editor is locked in the DMS; the unlock task releases
-        // it once the file is no longer in use.
-        if (FileSystem.IsFileInUse(documentFileName))
+        using ( Stream syncFile = OpenSyncFile( syncFileName ) )
         {
-          try
+          // Thrown on a file-watcher thread, it is caught below and logged.
+          if ( syncFile == null ) throw new Exception("Cannot open sync file");
+
+          XElement xe = XElement.Load(syncFile);
+
+          #region Document locking
+
+          // Dokument is locked, find it's document id
+          _Log.Debug("Check if document is in use");
+          // Only a document that is open in an editor is locked in the DMS; the unlock task releases
+          // it once the file is no longer in use.
+          if (FileSystem.IsFileInUse(documentFileName))
           {
-            DmsLogin();
+            try
+            {
+              DmsLogin();
 
-            _Log.Debug("Used Document: Get information about document to lock it");
-            int documentId = xe.Element("Sync").Element("DocumentId").Value.ToInt();
-            var fileCabinetGuid = new Guid(xe.Element("Sync").Element("FileCabinet").Value);
+              _Log.Debug("Used Document: Get information about document to lock it");
+              int documentId = xe.Element("Sync").Element("DocumentId").Value.ToInt();
+              var fileCabinetGuid = new Guid(xe.Element("Sync").Element("FileCabinet").Value);
 
-            _Log.Debug("Used Document: Get Document from Docuware");
-            var document = DmsProxy.GetDocumentFromFileCabinet(fileCabinetGuid, documentId);
+              _Log.Debug("Used Document: Get Document from Docuware");
+              var document = DmsProxy.GetDocumentFromFileCabinet(fileCabinetGuid, documentId);
 
-            _lockedFiles.Add(new LockedFileInfo
-                             {
-                               FullPath = documentFileName,
-                               Document = document
-                             });
+              _lockedFiles.Add(new LockedFileInfo
+                               {
+                                 FullPath = documentFileName,
+                                 Document = document
+                               });
 
-            _Log.DebugFormat("LockDocument FC: {0}   ID: {1}", fileCabinetGuid, documentId);
-            DmsProxy.LockDocument(fileCabinetGuid, documentId);
+              _Log.DebugFormat("LockDocument FC: {0}   ID: {1}", fileCabinetGuid, documentId);
+              DmsProxy.LockDocument(fileCabinetGuid, documentId);
+            }
+            catch (Exception ex)
+            {
+              _Log.Error("Error locking document.", ex);
+            }
           }
-          catch (Exception ex)
-          {
-            _Log.Error("Error locking document.", ex);
-          }
-        }
 
-        #endregion
+          #endregion
         
-        syncFile.Close();
+          syncFile.Close();
+        }
+      }
+      catch (Exception ex)
+      {
+        _Log.Error("Cannot read sync file.", ex);
       }
     }
 
@@ -964,22 +983,32 @@ namespace Telmevio.ArchiveXplorer.WatchDog
 
       #endregion
 
-      using ( Stream syncFile = OpenSyncFile( syncFileName ) )
+      try
       {
-        if ( syncFile == null ) throw new Exception("Cannot open sync file");
-
-        XElement xe = XElement.Load(syncFile);
-
-        int documentId = xe.Element("Sync").Element("DocumentId").Value.ToInt();
-        var fileCabinetGuid = new Guid(xe.Element("Sync").Element("FileCabinet").Value);
-
+        using ( Stream syncFile = OpenSyncFile( syncFileName ) )
         {
-          // The store runs on a separate task so the dialog and DMS calls do not block the
-          // watcher's event thread.
-          Task.Factory.StartNew( () => DocumentChangedTask( fileCabinetGuid , documentId , e.FullPath ) );
-        }
+          if ( syncFile == null ) throw new Exception("Cannot open sync file");
 
-        syncFile.Close();
+          XElement xe = XElement.Load(syncFile);
+
+          int documentId = xe.Element("Sync").Element("DocumentId").Value.ToInt();
+          var fileCabinetGuid = new Guid(xe.Element("Sync").Element("FileCabinet").Value);
+
+          {
+            // The store runs on a separate task so the dialog and DMS calls do not block the
+            // watcher's event thread.
+            Task.Factory.StartNew( () => DocumentChangedTask( fileCabinetGuid , documentId , e.FullPath ) );
+          }
+
+          syncFile.Close();
+        }
+      }
+      catch (Exception ex)
+      {
+        // No store was started, so the next change of the file is taken again.
+        _Log.Error(ex.Message, ex);
+        string notUsed;
+        _ignoreFileChangedEvent.TryRemove(e.FullPath, out notUsed);
       }
     }
 

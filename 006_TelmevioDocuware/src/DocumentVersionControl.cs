@@ -35,9 +35,9 @@ namespace Telmevio.Docuware
         public DocumentVersionControl(DocumentVersion versionInfo, DocumentVersion minimumDocumentVersion)
             : this()
         {
-            // _version is the caller's object. Spin edits replace it with a new instance, while
-            // comment edits change it in place.
-            _version = versionInfo;
+            // _version is the caller's object, shown in the spins and the comment box. Spin edits
+            // replace it with a new instance, while comment edits change it in place.
+            Version = versionInfo;
             // The current version is copied without the comment, so later edits to _version do not
             // change what is shown as current.
             InitialVersion = new DocumentVersion(versionInfo.Major, versionInfo.Minor);

@@ -483,7 +483,7 @@ namespace Telmevio.Docuware
             container.BeginInit();
 
             int totalHeight = 0;
-            int minLabelWidth = fieldsContainerControl.SplitterPosition;
+            int minLabelWidth = container.SplitterPosition;
 
             using (Graphics g = this.CreateGraphics())
             {
@@ -502,7 +502,7 @@ namespace Telmevio.Docuware
                     minLabelWidth = 300;
             }
 
-            fieldsContainerControl.SplitterPosition = minLabelWidth;
+            container.SplitterPosition = minLabelWidth;
 
             container.Height = totalHeight;
 
@@ -528,7 +528,7 @@ namespace Telmevio.Docuware
                 control.Location = 
                     new System.Drawing.Point(0, top);
                 control.Size = 
-                    new System.Drawing.Size(container.Panel2.Width, FIELD_HEIGHT);
+                    new System.Drawing.Size(container.Panel2.Width, fieldHeight);
                 control.Anchor = AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right;
                 control.Visible = true;
                 container.Panel2.Controls.Add(control);

@@ -27,7 +27,19 @@ namespace RestartWindowsExplorer
             foreach (Process process in processes)
             {
                 if (process.ProcessName.ToLower().StartsWith("explore"))
-                    process.Kill();
+                {
+                    // A shell that has ended meanwhile, or may not be ended, does not stop the restart.
+                    try
+                    {
+                        process.Kill();
+                    }
+                    catch (InvalidOperationException)
+                    {
+                    }
+                    catch (System.ComponentModel.Win32Exception)
+                    {
+                    }
+                }
             }
         }
 

@@ -1,6 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.Threading;
+using System.Threading.Tasks;
 using System.Drawing;
 using System.Windows.Forms;
 using DocuWare.WebIntegration;
@@ -81,7 +82,7 @@ namespace Telmevio.WebInfusion
 
         }
 
-        private void OnDocumentCompleted(object sender, WebBrowserDocumentCompletedEventArgs e)
+        private async void OnDocumentCompleted(object sender, WebBrowserDocumentCompletedEventArgs e)
         {
 
             // OnDocumentCompleted also fires for the about:blank navigation made after the dialog
@@ -95,15 +96,16 @@ namespace Telmevio.WebInfusion
 
             var tries = 0;
 
-            // Polls up to 4 times, 250 ms apart, so it waits about one second at most. If
-            // WebClient never appears in that time, ScriptData is not run for this page.
+            // Polls up to 4 times, 250 ms apart, so it waits about one second at most; the page's
+            // scripts run meanwhile. If WebClient never appears in that time, ScriptData is not
+            // run for this page.
             while (tries < 4)
             {
                 bool isReady = (bool) Browser.Document.InvokeScript("isReadyForPlatformUI");
 
                 if (!isReady)
                 {
-                    Thread.Sleep(250);
+                    await Task.Delay(250);
                     tries++;
                 }
                 else

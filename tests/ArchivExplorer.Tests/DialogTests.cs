@@ -155,6 +155,9 @@ namespace ArchivExplorer.Tests
             Assert.Equal("1.0", shownCurrent);
             Assert.Equal(DocumentChangedDialogResult.StoreVersion, dialog.Result);
             Assert.Equal(("1.1", "small fix"), (dialog.NewVersion.ToString(), dialog.NewVersion.Comment));
+            // The control made with a version shows it, and hands it back with its comment.
+            var control = new DocumentVersionControl(new DocumentVersion(1, 2, "note"));
+            Assert.Equal(("1.2", "note"), (control.Version.ToString(), control.Version.Comment));
         }
 
         [Fact]

@@ -157,13 +157,23 @@ namespace ArchivExplorer.Tests
         {
             Create(false).MaximumFileLifecycle = TimeSpan.FromMinutes(10);
             _observer.EmptyFileMaximumLifecycle = TimeSpan.Zero;
+            // Started again after a stop, as it runs then.
+            _observer.Start();
+            _observer.Stop();
             _observer.Start();
             string edited = Download("Rechnungen", 3, "RE-1003.pdf", "edited");
             Edit(edited);
             _observer.CreateSyncFile(edited, Invoices, null, 3);
-            Until(() => Document(Invoices, 3).Attribute("lockedBy") != null);
-            _editors.Single().Kill();
+            // A document whose lock is released elsewhere cannot be unlocked; its copy waits for the next pass.
+            string released = Download("Rechnungen", 8, "RE-1008.pdf", "edited");
+            Edit(released);
+            _observer.CreateSyncFile(released, Invoices, null, 8);
+            Until(() => Document(Invoices, 3).Attribute("lockedBy") != null && Document(Invoices, 8).Attribute("lockedBy") != null);
+            _editors.ForEach(e => e.Kill());
             _editors.Clear();
+            var server = XDocument.Load(Path.Combine(Root, "dwserver", "server.xml"));
+            server.Descendants("document").Single(d => (int)d.Attribute("id") == 8 && (string)d.Parent.Attribute("id") == Invoices.ToString()).Attribute("lockedBy").Remove();
+            server.Save(Path.Combine(Root, "dwserver", "server.xml"));
             string old = Download("Rechnungen", 4, "RE-1004.pdf", "old");
             _observer.CreateSyncFile(old, Invoices, null, 4);
             string oldInUse = Download("Rechnungen", 5, "RE-1005.pdf", "old");
@@ -176,7 +186,7 @@ namespace ArchivExplorer.Tests
             // The task wakes once a minute; the files go one after the other.
             Until(() => !new[] { edited, edited + ".sync", old, old + ".sync", empty }.Any(File.Exists), 80);
             Assert.Null(Document(Invoices, 3).Attribute("lockedBy"));
-            Assert.True(File.Exists(oldInUse) && File.Exists(young));
+            Assert.True(File.Exists(oldInUse) && File.Exists(young) && File.Exists(released));
         }
 
         [Fact]
@@ -189,6 +199,14 @@ namespace ArchivExplorer.Tests
             Until(() => _notes.Count == 1);
             Assert.Equal(NotificationIcon.Error, _notes[0].Icon);
             Assert.StartsWith("It was impossible to store the new document version in DocuWare.", _notes[0].Message);
+            // A sync file that cannot be read starts no store; the next change is taken again.
+            string sync = File.ReadAllText(file + ".sync");
+            File.WriteAllText(file + ".sync", "<AXFS>");
+            File.WriteAllText(file, "changed again");
+            Thread.Sleep(2000);
+            File.WriteAllText(file + ".sync", sync);
+            File.WriteAllText(file, "changed a third time");
+            Until(() => _notes.Count == 2);
         }
 
         [Fact]
@@ -227,12 +245,17 @@ namespace ArchivExplorer.Tests
                 watcher.Deleted += record;
                 watcher.EnableRaisingEvents = true;
                 Until(() => events.Count == 1 && Directory.GetFiles(folder).Select(Path.GetFileName).SequenceEqual(new[] { "3.axsyncr" }));
+                // Stopped and started again, it goes on reporting.
+                watcher.EnableRaisingEvents = false;
+                watcher.EnableRaisingEvents = true;
                 File.AppendAllText(document, " and changed");
                 Until(() => events.Count == 2);
                 File.Delete(document);
                 Until(() => events.Count == 3 && Directory.GetFiles(folder).Length == 0);
             }
             Assert.Equal(new[] { "Created", "Changed", "Deleted" }.Select(e => e + " " + document), events);
+            // One never started has nothing to stop.
+            new FileFolderWatcher(folder).Dispose();
         }
     }
 }

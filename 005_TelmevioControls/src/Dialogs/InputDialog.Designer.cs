@@ -32,7 +32,7 @@ namespace Telmevio.Controls.Dialogs
             labelText.Text = "labelControlText";
 
             btnOk.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
-            btnOk.DialogResult = DialogResult.Cancel;
+            btnOk.DialogResult = DialogResult.OK;
             btnOk.Location = new System.Drawing.Point(186, 86);
             btnOk.Name = "btnOk";
             btnOk.Size = new System.Drawing.Size(75, 23);
