@@ -17,12 +17,12 @@ namespace Telmevio.WebInfusion
         /// Produces Base64 text so a document and its fields can travel as a plain string;
         /// DeserializeDocument reverses it.
         /// </summary>
-        public static string SerializeDocument(StoreViewDocument obj)
+        public static string SerializeDocument(StoreViewDocument document)
         {
             using (MemoryStream ms = new MemoryStream())
             {
                 BinaryFormatter bf = new BinaryFormatter();
-                bf.Serialize(ms, obj);
+                bf.Serialize(ms, document);
                 return Convert.ToBase64String(ms.ToArray());
             }
         }

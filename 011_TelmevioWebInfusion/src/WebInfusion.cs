@@ -43,14 +43,14 @@ namespace Telmevio.WebInfusion
             string url = CreateIntegrationUrl(parameters);
 
             var processParams = CreateWebInfusionArguments(IntegrationType.SV, url, documentIds, HostApplicationName);
-            using (Process displayError = Process.Start(GetExecutablePath(), processParams))
+            using (Process helperProcess = Process.Start(GetExecutablePath(), processParams))
             {
                 // Blocks the caller until the helper program exits; the exit code carries the dialog
                 // outcome.
-                displayError.WaitForExit(int.MaxValue);
+                helperProcess.WaitForExit(int.MaxValue);
                 // The exit code is cast directly, so a value outside ResultType yields an unnamed enum
                 // value rather than an error.
-                return (ResultType)displayError.ExitCode;
+                return (ResultType)helperProcess.ExitCode;
             }
         }
 
@@ -78,10 +78,10 @@ namespace Telmevio.WebInfusion
             // The single id goes through the list overload, so the helper always receives an -ids
             // list.
             var processParams = CreateWebInfusionArguments(IntegrationType.RS, url, documentId, HostApplicationName);
-            using (Process displayError = Process.Start(GetExecutablePath(), processParams))
+            using (Process helperProcess = Process.Start(GetExecutablePath(), processParams))
             {
-                displayError.WaitForExit(int.MaxValue);
-                return (ResultType)displayError.ExitCode;
+                helperProcess.WaitForExit(int.MaxValue);
+                return (ResultType)helperProcess.ExitCode;
             }
         }
 
