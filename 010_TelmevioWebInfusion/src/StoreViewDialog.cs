@@ -1,19 +1,16 @@
 using System;
 using System.ComponentModel;
-using System.Threading;
 using System.Threading.Tasks;
 using System.Drawing;
 using System.Windows.Forms;
 using DocuWare.WebIntegration;
-using Microsoft.CSharp.RuntimeBinder;
-using System.Drawing.Imaging;
 using System.Diagnostics.CodeAnalysis;
 using System.Collections.Generic;
 
 namespace Telmevio.WebInfusion
 {
     /// <summary>
-    /// Summary description for BrowserForm.
+    /// Shows a web-client dialog in a browser control.
     /// </summary>
     public class StoreViewDialog : Form
     {
@@ -63,7 +60,7 @@ namespace Telmevio.WebInfusion
    
 
         /// <summary>
-        /// Initializes a new instance of the @BrowserForm class
+        /// Initializes a new instance of the @StoreViewDialog class
         /// </summary>
         public StoreViewDialog(IntegrationType integrationType, string docids)
         {
@@ -127,7 +124,7 @@ namespace Telmevio.WebInfusion
         /// <summary>
         /// Fired on form activation
         /// </summary>
-        private void BrowserForm_Activated(object sender, EventArgs e)
+        private void StoreViewDialog_Activated(object sender, EventArgs e)
         {
             // set focus to browser control when form is restored from background
             if (_browserFocused && this.browserControl.Document != null)
@@ -141,7 +138,7 @@ namespace Telmevio.WebInfusion
         /// <summary>
         /// Fired on form deactivation
         /// </summary>
-        private void BrowserForm_Deactivate(object sender, EventArgs e)
+        private void StoreViewDialog_Deactivate(object sender, EventArgs e)
         {
             // remember focus-state of this form control when the form is deactivated
             if (this.browserControl.Focused)
@@ -179,10 +176,9 @@ namespace Telmevio.WebInfusion
                 var storeResult = jsArgs.storeResult;
                 var docInfo = jsArgs.resultDocumentInfo;
                 int sourceId = (int) storeResult.sourceDocId;
-                int storeId = (int) docInfo.docId;
                 // A non-zero id here is the only thing that makes Completed report OK. If any
                 // member is missing, the id stays 0.
-                _storedDocumentId = storeId;
+                _storedDocumentId = (int) docInfo.docId;
             }
             catch
             {
@@ -229,19 +225,19 @@ namespace Telmevio.WebInfusion
                         if (field.OverrideValue)
                         {
                             // The script helper also sets IsNull to true when the value is null.
-                            jsArgs.setValueAt(i, (object) field.Item);
+                            jsArgs.setValueAt(i, field.Item);
                         }
                     }
                 }
 
-                foreach (var ad in Document.Fields.Values)
+                foreach (var storeField in Document.Fields.Values)
                 {
-                    if(overridedFields.Contains(ad.FieldName) ){
+                    if(overridedFields.Contains(storeField.FieldName) ){
                         continue;
                     }
 
                     // GetItemType becomes the field's ItemElementName in the script.
-                    jsArgs.addField(ad.FieldName, ad.FieldLabel, (object) ad.Item, ad.GetItemType(),ad.IsNull,ad.ReadOnly);
+                    jsArgs.addField(storeField.FieldName, storeField.FieldLabel, storeField.Item, storeField.GetItemType(),storeField.IsNull,storeField.ReadOnly);
                 }
             }
             catch
@@ -367,16 +363,14 @@ namespace Telmevio.WebInfusion
         [Localizable(false)]
         private void SetScriptData()
         {
-            var docids = _docids;
-            
             String script = String.Empty;
             switch (_integrationType)
             {
                 case IntegrationType.PostURLDataProcessor_Platform:
-                    // docids is spliced unquoted into a JavaScript array literal. For example,
+                    // _docids is spliced unquoted into a JavaScript array literal. For example,
                     // "12,15" gives docIds: [12,15], and an empty string gives an empty array.
                     script =
-                        "{docIds: [" + docids + "],"
+                        "{docIds: [" + _docids + "],"
                         + "waitForDocContent: true,"
                         + "storeSettings: {"
                             + "isDeleteSourceAvailable: false,"
@@ -479,8 +473,8 @@ namespace Telmevio.WebInfusion
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
             this.Controls.Add(this.browserControl);
             this.Name = "StoreViewDialog";
-            this.Activated += new System.EventHandler(this.BrowserForm_Activated);
-            this.Deactivate += new System.EventHandler(this.BrowserForm_Deactivate);
+            this.Activated += new System.EventHandler(this.StoreViewDialog_Activated);
+            this.Deactivate += new System.EventHandler(this.StoreViewDialog_Deactivate);
             this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.StoreViewDialog_FormClosing);
             this.Shown += new System.EventHandler(this.StoreViewDialog_Shown);
             this.ResumeLayout(false);
