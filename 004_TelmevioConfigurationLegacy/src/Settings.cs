@@ -88,17 +88,17 @@ namespace Telmevio.Configuration.Legacy
         {
             // The document is loaded once and cached. Save and delete reset the cache to null, so
             // the next read reloads the file from disk; a load that fails caches nothing.
-            if (xml == null)
+            if (_xml == null)
             {
                 var loaded = new XmlDocument();
                 loaded.Load(_configFileName);
-                xml = loaded;
+                _xml = loaded;
             }
             if (string.IsNullOrWhiteSpace(config))
                 config = "General";
             // The section name is inserted into the path as is. Only the key goes through
             // XPathLiteral, so config must be a valid element name.
-            var node = xml?.DocumentElement?.SelectSingleNode($"/configuration/appSettings/{config}/setting[@name={XPathLiteral(key)}]");
+            var node = _xml?.DocumentElement?.SelectSingleNode($"/configuration/appSettings/{config}/setting[@name={XPathLiteral(key)}]");
             return node != null ? (node.Attributes?.GetNamedItem("value").Value ?? string.Empty) : string.Empty;
         }
 
@@ -115,7 +115,7 @@ namespace Telmevio.Configuration.Legacy
             // place. It no longer matches by name afterwards.
             node.RemoveAll();
             xml.Save(_configFileName);
-            this.xml = null;
+            _xml = null;
             return true;
         }
 
@@ -160,7 +160,7 @@ namespace Telmevio.Configuration.Legacy
                 elem.Attributes.GetNamedItem("value").Value = value;
             }
             xml.Save(_configFileName);
-            this.xml = null;
+            _xml = null;
         }
 
         private static string XPathLiteral(string value)
@@ -179,7 +179,7 @@ namespace Telmevio.Configuration.Legacy
 
         private string _appName;
         private string _configFileName;
-        private XmlDocument xml = null;
+        private XmlDocument _xml = null;
 
 
     }
