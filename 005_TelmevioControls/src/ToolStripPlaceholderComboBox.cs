@@ -7,14 +7,10 @@ namespace Telmevio.Controls
     {
         public ToolStripPlaceholderComboBox() : base(new PlaceholderComboBox())
         {
-            ComboBoxTree.Width = 180;
+            PlaceholderComboBox.Width = 180;
         }
 
-        /// <summary>
-        /// Keeps the name ComboBoxTree, but the constructor hosts a PlaceholderComboBox, so this
-        /// cast succeeds.
-        /// </summary>
-        public PlaceholderComboBox ComboBoxTree
+        public PlaceholderComboBox PlaceholderComboBox
         {
             get { return Control as PlaceholderComboBox; }
         }
