@@ -134,7 +134,7 @@ namespace Telmevio.Imaging
 		public List<int> GetPagesMatchingText(TelmevioFile file, TelmevioOcr ocrSettings, string matchValue, MatchRule rule, string regex, out List<TelmevioOcr> matchingOcrs)
 		{
 			matchingOcrs = new List<TelmevioOcr>();
-			var res = new List<int>();
+			var pages = new List<int>();
 
 			using (var doc = new PdfDocument(file.Path, FileMode.Open, FileAccess.Read, PdfFormat.Pdf_16))
 			{
@@ -165,19 +165,19 @@ namespace Telmevio.Imaging
 						if (!string.IsNullOrWhiteSpace(value) && value != lastMatchingValue)
 						{
 							lastMatchingValue = value;
-							res.Add(i);
+							pages.Add(i);
 							matchingOcrs.Add(new TelmevioOcr { Language = ocrSettings.Language, Region = ocrSettings.Region, Value = value });
 						}
 					}
 					else if (ValidateRule(value, matchValue, rule, regex))
 					{
-						res.Add(i);
+						pages.Add(i);
 						matchingOcrs.Add(new TelmevioOcr { Language = ocrSettings.Language, Region = ocrSettings.Region, Value = value });
 					}
 				}
 			}
 
-			return res;
+			return pages;
 		}
 
 		public ITextExtractionSettings Settings

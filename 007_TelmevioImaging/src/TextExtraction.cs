@@ -128,8 +128,8 @@ namespace Telmevio.Imaging
 		/// <returns></returns>
 		protected RecognitionRegion RecalcRegion(RecognitionRegion region, VintasoftImage image)
 		{
-			double resHorizontal = (double)image.Resolution.Horizontal;
-			double resVertical = (double)image.Resolution.Vertical;
+			double resHorizontal = image.Resolution.Horizontal;
+			double resVertical = image.Resolution.Vertical;
 
 			var newX = Convert.ToInt32(region.Region.X / 300.0 * resHorizontal);
 			var newY = Convert.ToInt32(region.Region.Y / 300.0 * resVertical);

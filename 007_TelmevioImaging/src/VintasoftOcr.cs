@@ -65,10 +65,10 @@ namespace Telmevio.Imaging
 				{
 					// Rendering goes up to at least 300 DPI and never below the image's own
 					// resolution, to match the 300 DPI region coordinates.
-					var res = 300f;
+					var resolution = 300f;
 					if (col[0].Resolution.Horizontal > 300)
-						res = (float)col[0].Resolution.Horizontal;
-					col.SetRenderingSettings(new Vintasoft.Imaging.Codecs.Decoders.RenderingSettings(res, res,
+						resolution = (float)col[0].Resolution.Horizontal;
+					col.SetRenderingSettings(new Vintasoft.Imaging.Codecs.Decoders.RenderingSettings(resolution, resolution,
 						System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic,
 						System.Drawing.Drawing2D.SmoothingMode.None));
 				}
@@ -94,10 +94,10 @@ namespace Telmevio.Imaging
 				//octet-stream is raw image data and need to assign the rendering settings
 				if (_settings.ResizeRegion)
 				{
-					var res = 300f;
+					var resolution = 300f;
 					if (image.Resolution.Horizontal > 300)
-						res = (float)image.Resolution.Horizontal;
-					image.RenderingSettings = new Vintasoft.Imaging.Codecs.Decoders.RenderingSettings(res, res,
+						resolution = (float)image.Resolution.Horizontal;
+					image.RenderingSettings = new Vintasoft.Imaging.Codecs.Decoders.RenderingSettings(resolution, resolution,
 						System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic,
 						System.Drawing.Drawing2D.SmoothingMode.None);
 				}
@@ -155,9 +155,9 @@ namespace Telmevio.Imaging
 		{
 			matchingOcrs = new List<TelmevioOcr>();
 
-			var res = new List<int>();
+			var pages = new List<int>();
 			if (file == null || !File.Exists(file.Path))
-				return res;
+				return pages;
 			// Disposed in finally so that page images are released on every path, including the
 			// early return.
 			var col = new ImageCollection();
@@ -171,7 +171,7 @@ namespace Telmevio.Imaging
 				{
 					Log.ErrorFormat("Cannot convert file into ImageCollection. Message: {0}", ex.Message);
 					//no file convertible to vintasoft image. this can ben happen..
-					return res;
+					return pages;
 				}
 				// Rendering settings come from the shared Converter and are applied to the whole
 				// collection before iterating.
@@ -207,13 +207,13 @@ namespace Telmevio.Imaging
 						if (!string.IsNullOrWhiteSpace(value) && value != lastMatchingValue)
 						{
 							lastMatchingValue = value;
-							res.Add(i);
+							pages.Add(i);
 							matchingOcrs.Add(new TelmevioOcr { Language = ocrSettings.Language, Region = ocrSettings.Region, Value = value });
 						}
 					}
 					else if (ValidateRule(value, matchValue, rule, regex))
 					{
-						res.Add(i);
+						pages.Add(i);
 						matchingOcrs.Add(new TelmevioOcr { Language = ocrSettings.Language, Region = ocrSettings.Region, Value = value });
 					}
 				}
@@ -223,7 +223,7 @@ namespace Telmevio.Imaging
 				if (col != null)
 					col.ClearAndDisposeItems();
 			}
-			return res;
+			return pages;
 		}
 
 		public ITextExtractionSettings Settings

@@ -130,7 +130,7 @@ namespace Telmevio.Imaging.Viewer_Visual_Tools
                 {
                     _highlightTool.SelectedItem = value;
 
-                    OnCurrentRegionChaged();
+                    OnCurrentRegionChanged();
                 }
             }
         }
@@ -225,16 +225,16 @@ namespace Telmevio.Imaging.Viewer_Visual_Tools
 
             // This only raises the event; the subscriber has to remove the region.
             if (e.KeyCode == Keys.Delete)
-                OnCurentRegionDeleted();
+                OnCurrentRegionDeleted();
         }
 
-        protected void OnCurrentRegionChaged()
+        protected void OnCurrentRegionChanged()
         {
             if (CurrentRegionChanged != null)
                 CurrentRegionChanged(this, EventArgs.Empty);
         }
 
-        protected void OnCurentRegionDeleted()
+        protected void OnCurrentRegionDeleted()
         {
             if (CurrentRegionDeleted != null)
                 CurrentRegionDeleted(this, EventArgs.Empty);
