@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using Telmevio.Docuware.Controls;
 using DevExpress.XtraEditors;
 using DevExpress.XtraEditors.Repository;
-using Telmevio.Docuware;
 
 namespace Telmevio.Docuware
 {
@@ -23,7 +22,7 @@ namespace Telmevio.Docuware
         /// Set while OnSelectListOpen runs, because it calls ShowPopup and that can raise the popup
         /// event again; the nested call then returns at once.
         /// </summary>
-        bool _supressEvents = false;
+        bool _suppressEvents = false;
 
         public bool IsSearch
         {
@@ -124,7 +123,7 @@ namespace Telmevio.Docuware
             TokenEdit tokenEdit = (TokenEdit)sender;
             // Return commits the typed text as a token through Validate, and suppressing the key
             // stops it from being handled any further.
-            if (e.KeyData == Keys.Return || e.KeyData == Keys.Return)
+            if (e.KeyData == Keys.Return)
             {
                 e.SuppressKeyPress = true;
                 e.Handled = true;
@@ -156,12 +155,12 @@ namespace Telmevio.Docuware
 
         private void InputPopup(object sender, System.ComponentModel.CancelEventArgs e)
         {
-            if (_supressEvents)
+            if (_suppressEvents)
                 return;
 
-            _supressEvents = true;
+            _suppressEvents = true;
             OnSelectListOpen((PopupBaseEdit)sender);
-            _supressEvents = false;
+            _suppressEvents = false;
         }
 
         private void InputValidateToken(object sender, TokenEditValidateTokenEventArgs e)
@@ -191,7 +190,7 @@ namespace Telmevio.Docuware
             if (DmsField.IsFulltext)
                 return;
             
-            SelectListOpenEventArgs sea = new SelectListOpenEventArgs
+            SelectListOpenEventArgs args = new SelectListOpenEventArgs
             {
                 Control = control,
                 FieldValue = control.Text,
@@ -200,18 +199,18 @@ namespace Telmevio.Docuware
 
             // The subscriber fills SelectListValues synchronously, because the list is read right
             // after this call.
-            SelectListOpening(this, sea);
+            SelectListOpening(this, args);
 
             ((MRUEdit)control).Properties.Items.Clear();
             // The popup is shown only when at least one value came back. Null or empty leaves the
             // list cleared.
-            if (sea.SelectListValues != null && sea.SelectListValues.Count > 0)
+            if (args.SelectListValues != null && args.SelectListValues.Count > 0)
             {
-                ((MRUEdit)control).Properties.Items.AddRange(sea.SelectListValues);
+                ((MRUEdit)control).Properties.Items.AddRange(args.SelectListValues);
                 control.ShowPopup();
             }
 
-            if (IsSelective && sea.SelectListValues != null && sea.SelectListValues.Count == 0)
+            if (IsSelective && args.SelectListValues != null && args.SelectListValues.Count == 0)
                 ((MRUEdit)control).Properties.Items.Clear();
         }
 

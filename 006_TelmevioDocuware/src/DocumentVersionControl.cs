@@ -16,7 +16,7 @@ namespace Telmevio.Docuware
         /// Set while the control writes the spin values itself, so the changing and changed
         /// handlers neither validate, replace _version nor raise VersionChanged.
         /// </summary>
-        private bool _supressEvents;
+        private bool _suppressEvents;
         private DocumentVersion _initialVersion;
         private DocumentVersion _version = new DocumentVersion();
         private DocumentVersion _minimumVersion = new DocumentVersion();
@@ -59,13 +59,13 @@ namespace Telmevio.Docuware
 
                 // The flag must be set before the spins are written, or the changing handlers
                 // would validate and overwrite the value just assigned.
-                _supressEvents = true;
+                _suppressEvents = true;
                 spinMajor.Value = (decimal)_version.Major;
                 spinMinor.Value = (decimal)_version.Minor;
                 txtComment.Text = _version.Comment;
                 ApplyVersionToControls(_version);
 
-                _supressEvents = false;
+                _suppressEvents = false;
             }
         }
 
@@ -111,7 +111,7 @@ namespace Telmevio.Docuware
 
         void spinMajor_EditValueChanging(object sender, ChangingEventArgs e)
         {
-            if (_supressEvents)
+            if (_suppressEvents)
                 return;
 
             decimal major = Convert.ToDecimal(e.NewValue);
@@ -134,7 +134,7 @@ namespace Telmevio.Docuware
 
         void spinMinor_EditValueChanging(object sender, ChangingEventArgs e)
         {
-            if (_supressEvents)
+            if (_suppressEvents)
                 return;
 
             decimal minor = Convert.ToDecimal(e.NewValue);
@@ -158,7 +158,7 @@ namespace Telmevio.Docuware
         /// </summary>
         private void MajorMinor_EditValueChanged(object sender, EventArgs e)
         {
-            if (_supressEvents)
+            if (_suppressEvents)
                 return;
 
             OnVersionChanged(_version);
@@ -168,12 +168,12 @@ namespace Telmevio.Docuware
 
         private void btnIncrementMajor_Click(object sender, EventArgs e)
         {
-            _supressEvents = true;
+            _suppressEvents = true;
             // Both buttons start from the copy in txtCurrentMajor.Tag, that is the initial
             // version, not from the spin values.
             Version = ((DocumentVersion)txtCurrentMajor.Tag).NextMajor(false);
             OnVersionChanged(_version);
-            _supressEvents = false;
+            _suppressEvents = false;
         }
 
         #endregion
@@ -182,10 +182,10 @@ namespace Telmevio.Docuware
 
         private void btnIncrementMinor_Click(object sender, EventArgs e)
         {
-            _supressEvents = true;
+            _suppressEvents = true;
             Version = ((DocumentVersion)txtCurrentMajor.Tag).NextMinor();
             OnVersionChanged(_version);
-            _supressEvents = false;
+            _suppressEvents = false;
         }
 
         #endregion

@@ -28,7 +28,7 @@ namespace Telmevio.Docuware
         private MetadataCollection collCommitedFieldContent;
         private bool _isSearchDialog;
         private bool _ignoreEmptyEntriesVisible;
-        private bool _supress;
+        private bool _suppressEvents;
 
         private XtraTabControl tabControlFieldCategories;
         private XtraTabPage pageFields;
@@ -166,11 +166,11 @@ namespace Telmevio.Docuware
             }
             set
             {
-                _supress = true;
+                _suppressEvents = true;
 
                 checkIgnoreEmptyEntries.Checked = value;
 
-                _supress = false;
+                _suppressEvents = false;
             }
         }
         
@@ -275,46 +275,46 @@ namespace Telmevio.Docuware
         {
             List<DocuwareField> fields = this.DmsProxy.GetDialogFields(this.FileCabinetId, this.DialogId);
 
-            foreach (DocuwareField acaDmsField in fields)
+            foreach (DocuwareField dmsField in fields)
             {
                 // ignore ignored fields
-                if (IgnoredFields != null && IgnoredFields.Contains(acaDmsField.DatabaseName))
+                if (IgnoredFields != null && IgnoredFields.Contains(dmsField.DatabaseName))
                     continue;
 
                 // ignore fulltext fields in editor dialog
-                if (acaDmsField.IsFulltext && !IsSearchDialog)
+                if (dmsField.IsFulltext && !IsSearchDialog)
                     continue;
 
                 IFieldControl fieldControl = null;
 
-                if (acaDmsField.FieldType == typeof(DateTime))
-                    fieldControl = new DateFieldControl(acaDmsField.HasTime);
-                else if (acaDmsField.FieldType == typeof(Int32))
+                if (dmsField.FieldType == typeof(DateTime))
+                    fieldControl = new DateFieldControl(dmsField.HasTime);
+                else if (dmsField.FieldType == typeof(Int32))
                     fieldControl = new TextFieldControl(TextFieldControl.Appearance.Numeric);
-                else if (acaDmsField.IsKeyword)
+                else if (dmsField.IsKeyword)
                     fieldControl = new BetterKeywordFieldControl();
                 else
                 {
-                    if (acaDmsField.IsFulltext)
+                    if (dmsField.IsFulltext)
                         fieldControl = new TextFieldControl(TextFieldControl.Appearance.MultiLine);
                     else
                         fieldControl = new TextFieldControl();
                 }
 
-                fieldControl.DmsField = acaDmsField;
-                fieldControl.FieldLabel = acaDmsField.DisplayName;
-                fieldControl.FieldName = acaDmsField.DatabaseName;
+                fieldControl.DmsField = dmsField;
+                fieldControl.FieldLabel = dmsField.DisplayName;
+                fieldControl.FieldName = dmsField.DatabaseName;
                 fieldControl.DmsProxy = this.DmsProxy;
-                fieldControl.IsReadOnly = acaDmsField.IsReadOnly;
+                fieldControl.IsReadOnly = dmsField.IsReadOnly;
                 fieldControl.IsSearch = this.IsSearchDialog;
-                fieldControl.IsSelective = this.PreselectedSelectives.Contains(acaDmsField.DatabaseName);
+                fieldControl.IsSelective = this.PreselectedSelectives.Contains(dmsField.DatabaseName);
                 fieldControl.HideSelectiveIndicator = this.HideSelectiveIndicator;
-                fieldControl.MaxInputLength = (acaDmsField.FieldLength > 0) ? acaDmsField.FieldLength : int.MaxValue;
+                fieldControl.MaxInputLength = (dmsField.FieldLength > 0) ? dmsField.FieldLength : int.MaxValue;
                 fieldControl.ValidationProvider = this.validationProvider;
                 
                 // set field content to predefined field value if it is set - otherwise take the field content from ArchiveFields
-                if (!string.IsNullOrWhiteSpace(acaDmsField.PredefinedValue))
-                    fieldControl.LeftValue = acaDmsField.PredefinedValue;
+                if (!string.IsNullOrWhiteSpace(dmsField.PredefinedValue))
+                    fieldControl.LeftValue = dmsField.PredefinedValue;
                 else if (this.PresetFieldContent != null && this.PresetFieldContent.Contains(fieldControl.FieldName))
                     fieldControl.LeftValue = this.PresetFieldContent[fieldControl.FieldName].FieldValue;
                 
@@ -640,11 +640,11 @@ namespace Telmevio.Docuware
             var precondition = DmsProxy.NewMetadataList(FileCabinetGuid);
             foreach (IFieldControl fieldControl in fieldControls)
             {
-                string vaguerightvalue = fieldControl.LeftValue;
-                if (!String.IsNullOrWhiteSpace(vaguerightvalue))
-                    vaguerightvalue = vaguerightvalue.TrimMatchingQuotes('"');
+                string value = fieldControl.LeftValue;
+                if (!String.IsNullOrWhiteSpace(value))
+                    value = value.TrimMatchingQuotes('"');
 
-                precondition.SetValue(fieldControl.FieldName, vaguerightvalue, false);
+                precondition.SetValue(fieldControl.FieldName, value, false);
             }
 
             e.SelectListValues = DmsProxy.GetSelectList(this.FileCabinetId, this.DialogId, e.FieldName, precondition, e.IsSelective);
@@ -670,22 +670,22 @@ namespace Telmevio.Docuware
 
         private void checkIgnoreEmptyEntries_CheckedChanged(object sender, EventArgs e)
         {
-            if (_supress)
+            if (_suppressEvents)
                 return;
             
-            _supress = true; 
+            _suppressEvents = true; 
             
             if (checkIgnoreEmptyEntries.Checked)
             {
-                var dresult = System.Windows.Forms.MessageBox.Show(
+                var answer = System.Windows.Forms.MessageBox.Show(
                     Properties.Resources.FieldDialog_IgnoreEmptyEntries,
                     "DELETE empty fields",
                     MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation);
-                if (dresult == DialogResult.Cancel)
+                if (answer == DialogResult.Cancel)
                     checkIgnoreEmptyEntries.Checked = false;
             }
 
-            _supress = false;
+            _suppressEvents = false;
         }
 
         protected override void Dispose(bool disposing)

@@ -1,4 +1,3 @@
-using Telmevio.Docuware;
 using DevExpress.XtraEditors.DXErrorProvider;
 using System;
 using System.Windows.Forms;
