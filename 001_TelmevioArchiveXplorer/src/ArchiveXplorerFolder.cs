@@ -22,7 +22,6 @@ using Telmevio.Imaging;
 using Telmevio.Docuware.PlatformServices;
 using WebInfusionUtils = Telmevio.WebInfusion.WebInfusion;
 using WebInfusionResultType = Telmevio.WebInfusion.ResultType;
-using WebInfusionBasketDialogResult = Telmevio.WebInfusion.ResultType;
 
 #pragma warning disable 67
 
@@ -192,8 +191,7 @@ namespace Telmevio.ArchiveXplorer
         [Localizable(false)]
         public override NSETargetInfo GetNSETargetInfo()
         {
-            NSEItemAttributes flags = 0;
-            flags = NSEItemAttributes.NSE_ITEMATTRIBUTE_FILESYSTEM |
+            NSEItemAttributes flags = NSEItemAttributes.NSE_ITEMATTRIBUTE_FILESYSTEM |
                 NSEItemAttributes.NSE_ITEMATTRIBUTE_FILESYSTEMANCESTOR |
                 NSEItemAttributes.NSE_ITEMATTRIBUTE_FOLDER |
                 NSEItemAttributes.NSE_ITEMATTRIBUTE_LINKABLE |
@@ -362,8 +360,7 @@ namespace Telmevio.ArchiveXplorer
                 e.Menu.AddItem("break").Separator = true;
             }
 
-            bool webClientDialog = false;
-            webClientDialog = CurrentProfile.WebclientDialogs;
+            bool webClientDialog = CurrentProfile.WebclientDialogs;
 
             // For several documents the web-dialog mode shows index editing disabled, because the
             // web dialog handles one document only.
@@ -703,7 +700,7 @@ namespace Telmevio.ArchiveXplorer
                     if (dialog.ShowDialog() == DialogResult.Cancel)
                         return;
 
-                    List<string> modifiedDocumentFiles = new List<string>((IEnumerable<string>)dialog.GetDocumentFiles());
+                    List<string> modifiedDocumentFiles = new List<string>(dialog.GetDocumentFiles());
                     List<string> addedFiles = new List<string>();
                     // The page dialog returns existing files first. Anything past the original
                     // count is newly added.
@@ -830,12 +827,12 @@ namespace Telmevio.ArchiveXplorer
         [Localizable(false)]
         private void OpenInWebClient(int docId, bool forceResultList)
         {
-            string URL = CurrentProfile.WebClientUrl;
+            string webClientUrl = CurrentProfile.WebClientUrl;
             // Only the first "&p=V" is expected. Replace changes every occurrence to the
             // result-list page.
             if (forceResultList)
-                URL = URL.Replace("&p=V", "&p=RLV");
-            string url = URL + "&did=" + docId.ToString();
+                webClientUrl = webClientUrl.Replace("&p=V", "&p=RLV");
+            string url = webClientUrl + "&did=" + docId.ToString();
             Win32.ShellExecute(url);
         }
 
@@ -844,7 +841,7 @@ namespace Telmevio.ArchiveXplorer
         {
             // The web client is switched to its result list, and the query is sent Base64-encoded
             // in UTF-8.
-            string URL = CurrentProfile.WebClientUrl.Replace("&p=V", "&p=RLV") + "&q=";
+            string webClientUrl = CurrentProfile.WebClientUrl.Replace("&p=V", "&p=RLV") + "&q=";
             StringBuilder sbSearch = new StringBuilder();
             foreach (var item in searchFields)
             {
@@ -861,7 +858,7 @@ namespace Telmevio.ArchiveXplorer
                     sbSearch.Append(String.Format("[{0}]=\"{1}\"", item.FieldName, item.FieldValue));
                 }
             }
-            string url = URL + Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(sbSearch.ToString()));
+            string url = webClientUrl + Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(sbSearch.ToString()));
             Win32.ShellExecute(url);
         }
 
@@ -945,17 +942,17 @@ namespace Telmevio.ArchiveXplorer
                     dialog.FileCabinetId = CurrentProfile.FileCabinetGuid.ToString();
                     dialog.IsSearchDialog = false;
 
-                    bool showIgnoreEmptyEntriesChecbox = CurrentProfile.ShowDeleteEmptyFieldsCheckbox;
+                    bool showIgnoreEmptyEntriesCheckbox = CurrentProfile.ShowDeleteEmptyFieldsCheckbox;
 
                     // A single document is always edited with empty entries cleared, and the
                     // checkbox is hidden.
                     if (docIds.Count == 1)
                     {
-                        showIgnoreEmptyEntriesChecbox = false;
+                        showIgnoreEmptyEntriesCheckbox = false;
                         dialog.IgnoreEmptyEntriesChecked = true;
                     }
 
-                    dialog.IgnoreEmptyEntriesVisible = showIgnoreEmptyEntriesChecbox;
+                    dialog.IgnoreEmptyEntriesVisible = showIgnoreEmptyEntriesCheckbox;
                     dialog.HideSelectiveIndicator = false;
                     dialog.SystemFieldsVisible = (docIds.Count == 1);
                     dialog.DmsProxy = Dms;
@@ -1010,15 +1007,15 @@ namespace Telmevio.ArchiveXplorer
                             catch (Exception ex)
                             {
                                 Log.Error(String.Format("Error change index of document {0}", docId), ex);
-                                string s = String.Format(Properties.Resources.AXP_RenameFolder_ModifyIndexErrorMsg, docId, ex.Message);
-                                DialogResult r = MessageBox.Show(s, Properties.Resources.AXP_OpenIndexDialog_ChangeIndexErrorTitle, MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Exclamation);
-                                if (r == DialogResult.Abort)
+                                string message = String.Format(Properties.Resources.AXP_RenameFolder_ModifyIndexErrorMsg, docId, ex.Message);
+                                DialogResult answer = MessageBox.Show(message, Properties.Resources.AXP_OpenIndexDialog_ChangeIndexErrorTitle, MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Exclamation);
+                                if (answer == DialogResult.Abort)
                                 {
                                     break;
                                 }
                                 // Retry decrements i and repeats the same document. Abort leaves
                                 // the remaining documents unchanged but still returns true.
-                                if (r == DialogResult.Retry)
+                                if (answer == DialogResult.Retry)
                                     i--;
                             }
                         }
@@ -1075,8 +1072,8 @@ namespace Telmevio.ArchiveXplorer
         {
             try
             {
-                string ArchiveXplorerFolder = "\"::{20D04FE0-3AEA-1069-A2D8-08002B30309D}\\::{0C83238F-AE09-4467-89C1-5280BDD0A319}\\" + path.TrimStart('\\') + "\"";
-                Process.Start("explorer.exe", "/e,/select," + ArchiveXplorerFolder);
+                string folderPath = "\"::{20D04FE0-3AEA-1069-A2D8-08002B30309D}\\::{0C83238F-AE09-4467-89C1-5280BDD0A319}\\" + path.TrimStart('\\') + "\"";
+                Process.Start("explorer.exe", "/e,/select," + folderPath);
             }
             catch { }
         }
@@ -1157,14 +1154,14 @@ namespace Telmevio.ArchiveXplorer
             {
                 if (child is ArchiveXplorerItem)
                 {
-                    ArchiveXplorerItem aXPChild = child as ArchiveXplorerItem;
+                    ArchiveXplorerItem childItem = child as ArchiveXplorerItem;
                     // Each document is confirmed on its own, and a failure does not stop the rest.
-                    if (MessageBox.Show(String.Format(Properties.Resources.AXP_OnDelete_DeletePromptMsg, aXPChild.FullPath), Properties.Resources.AXP_OnDelete_DeletePromptTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
+                    if (MessageBox.Show(String.Format(Properties.Resources.AXP_OnDelete_DeletePromptMsg, childItem.FullPath), Properties.Resources.AXP_OnDelete_DeletePromptTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
                     {
                         try
                         {
-                            Dms.DeleteDocument(CurrentProfile.FileCabinetGuid, aXPChild.DocId);
-                            aXPChild.Delete();
+                            Dms.DeleteDocument(CurrentProfile.FileCabinetGuid, childItem.DocId);
+                            childItem.Delete();
                         }
                         catch (Exception ex)
                         {
@@ -1282,12 +1279,12 @@ namespace Telmevio.ArchiveXplorer
             columns = columnList.ToArray();
         }
 
-        private static ShellColumn CreateShellColumn(string caption, Guid formatIdentifier, int propertyIdentfier, ShellColumnDataType type)
+        private static ShellColumn CreateShellColumn(string caption, Guid formatIdentifier, int propertyIdentifier, ShellColumnDataType type)
         {
             return new ShellColumn(caption)
             {
                 FormatIdentifier = formatIdentifier,
-                PropertyIdentifier = propertyIdentfier,
+                PropertyIdentifier = propertyIdentifier,
                 DataType = type
             };
         }
@@ -1436,34 +1433,33 @@ namespace Telmevio.ArchiveXplorer
         [Localizable(false)]
         private IEnumerable<object> GetChildFoldersRoot()
         {
-            Dictionary<string, string> tempList = null;
-            tempList = new Dictionary<string, string>();
+            Dictionary<string, string> folderConfigs = new Dictionary<string, string>();
 
             // System folders only appear at the top level.
             if (FullPath.Length == 0)
             {
                 Log.Debug("Add system folders");
-                tempList.Add("\\" + Properties.Resources.AXP_SearchResultsFolderName, SYSFOLDER_SEARCH);
-                tempList.Add("\\" + Properties.Resources.AXP_VersionHistoryFolderName, SYSFOLDER_HISTORY);
-                tempList.Add("\\" + Properties.Resources.AXP_RecentLocationsFolderName, SYSFOLDER_RECENT);
+                folderConfigs.Add("\\" + Properties.Resources.AXP_SearchResultsFolderName, SYSFOLDER_SEARCH);
+                folderConfigs.Add("\\" + Properties.Resources.AXP_VersionHistoryFolderName, SYSFOLDER_HISTORY);
+                folderConfigs.Add("\\" + Properties.Resources.AXP_RecentLocationsFolderName, SYSFOLDER_RECENT);
             }
 
-            List<DocuwareFileCabinet> fileCabinetsViaWebsevice = null;
+            List<DocuwareFileCabinet> fileCabinets = null;
             Log.Debug("Add configurations");
             foreach (var profileName in LegacySettingsProvider.Configs.GetConfigNames())
             {
-                ArchiveProfile lclProfile = LegacySettingsProvider.Configs.GetProfile(profileName);
+                ArchiveProfile profile = LegacySettingsProvider.Configs.GetProfile(profileName);
 
                 // The first profile is used to connect, and the cabinet list is fetched once for
                 // all configs.
-                if (fileCabinetsViaWebsevice == null)
+                if (fileCabinets == null)
                 {
-                    Connect(IntPtr.Zero, lclProfile);
-                    fileCabinetsViaWebsevice = Dms.GetFileCabinets(false);
+                    Connect(IntPtr.Zero, profile);
+                    fileCabinets = Dms.GetFileCabinets(false);
                 }
 
                 // skip if not available
-                if (!fileCabinetsViaWebsevice.Any(fc => fc.Guid.Equals(lclProfile.FileCabinetGuid)))
+                if (!fileCabinets.Any(fc => fc.Guid.Equals(profile.FileCabinetGuid)))
                     continue;
 
                 // Config names with backslashes form nested groups. Each group level is shown as a
@@ -1496,13 +1492,13 @@ namespace Telmevio.ArchiveXplorer
                     if (!String.IsNullOrWhiteSpace(folderName))
                     {
                         string key = FullPath + @"\" + folderName.Split("\\".ToCharArray())[0];
-                        if (!tempList.ContainsKey(key))
+                        if (!folderConfigs.ContainsKey(key))
                         {
-                            int level = folderName.Count(f => f == '\\');
-                            if (level > 0)
-                                tempList.Add(key, "");
+                            int depth = folderName.Count(f => f == '\\');
+                            if (depth > 0)
+                                folderConfigs.Add(key, "");
                             else
-                                tempList.Add(key, profileName);
+                                folderConfigs.Add(key, profileName);
                         }
                         else Log.DebugFormat("Configuration already added: {0}", key);
                     }
@@ -1513,14 +1509,14 @@ namespace Telmevio.ArchiveXplorer
                     if (FullPath.Length > 0)
                         continue;
 
-                    if (!tempList.ContainsKey("\\" + profileName))
-                        tempList.Add("\\" + profileName, profileName);
+                    if (!folderConfigs.ContainsKey("\\" + profileName))
+                        folderConfigs.Add("\\" + profileName, profileName);
                     else Log.DebugFormat("Already added {0}", "\\" + profileName);
                 }
             }
 
-            List<object> folders = new List<object>(tempList.Count);
-            foreach (KeyValuePair<string, string> item in tempList)
+            List<object> folders = new List<object>(folderConfigs.Count);
+            foreach (KeyValuePair<string, string> item in folderConfigs)
             {
                 // A group folder has an empty config, so level 0 lets GetChildren list its root
                 // configs again.
@@ -1560,18 +1556,16 @@ namespace Telmevio.ArchiveXplorer
                 bool isLockedByCurrentUser = reader.ReadBoolean();
                 // Deserialized items are tied to the last real config, not the one they were
                 // serialized with.
-                ArchiveXplorerItem item = new ArchiveXplorerItem(fileName, docId, fileCabinetName, _lastConfigName, profileName) { IsMoreDocumentsItem = isMoreDocumentsItem, IsLockedByCurrentUser = isLockedByCurrentUser };
-                return item;
+                return new ArchiveXplorerItem(fileName, docId, fileCabinetName, _lastConfigName, profileName) { IsMoreDocumentsItem = isMoreDocumentsItem, IsLockedByCurrentUser = isLockedByCurrentUser };
             }
             if (type == 1) //ArchiveXplorerFolder
             {
-                int level = reader.ReadInt32();
+                int folderLevel = reader.ReadInt32();
                 string path = reader.ReadString();
                 string cfgName = reader.ReadString();
                 string parentCfgName = reader.ReadString();
                 // The document cap is not serialized, so 0 is passed.
-                ArchiveXplorerFolder folder = new ArchiveXplorerFolder(path, cfgName, level, 0) { parentConfigName = parentCfgName };
-                return folder;
+                return new ArchiveXplorerFolder(path, cfgName, folderLevel, 0) { parentConfigName = parentCfgName };
             }
             return null;
         }
@@ -1605,9 +1599,9 @@ namespace Telmevio.ArchiveXplorer
 
                 bool isQuickSearch = false;
                 //only simple quicksearch is supported, don't check for a dot in filename. 
-                string sWindowText = Win32.GetWindowText(e.HWnd);
+                string windowText = Win32.GetWindowText(e.HWnd);
                 foreach (string saveWord in LogicNP.EZNamespaceExtensions.Utils.SaveDialogWordList)
-                    if (sWindowText.IndexOf(saveWord, StringComparison.InvariantCultureIgnoreCase) >= 0)
+                    if (windowText.IndexOf(saveWord, StringComparison.InvariantCultureIgnoreCase) >= 0)
                     {
                         isQuickSearch = true;
                         break;
@@ -1711,7 +1705,7 @@ namespace Telmevio.ArchiveXplorer
                 if (hostType == CommonDialogType.NSE_COMMONDIALOGTYPE_SAVE || hostType == CommonDialogType.NSE_COMMONDIALOGTYPE_OTHER && selectedItems == null)
                 {
                     Log.DebugFormat("Save file as {0}", e.TextBoxFileName);
-                    FileSaveHelper saver = new FileSaveHelper(this, e.TextBoxFileName);
+                    new FileSaveHelper(this, e.TextBoxFileName);
                 }
                 if (hostType == CommonDialogType.NSE_COMMONDIALOGTYPE_OPEN && selectedItems != null) // File->Open
                 {
@@ -1751,10 +1745,10 @@ namespace Telmevio.ArchiveXplorer
         {
             // Folders always sort before documents.
             if (item2 is ArchiveXplorerItem) return -1;
-            ArchiveXplorerFolder s2 = item2 as ArchiveXplorerFolder;
+            ArchiveXplorerFolder otherFolder = item2 as ArchiveXplorerFolder;
             if (column.Index == 0)
             {
-                return name.CompareTo(s2.name);
+                return name.CompareTo(otherFolder.name);
             }
             return 0;
         }
@@ -1933,10 +1927,10 @@ namespace Telmevio.ArchiveXplorer
                 MetadataCollection batchCollection = Dms.NewMetadataList(CurrentProfile.FileCabinetGuid);
                 batchCollection.Merge(GetPathRelatedCriteria(false, internalPath, false, false, false), false);
 
-                // presetFields keeps the dialog's answer between files. With OkAll the dialog is
+                // presetFields keeps the dialog's answer between files. With CommitAll the dialog is
                 // not shown again and the same values are reused.
                 MetadataCollection presetFields = batchCollection.Clone();
-                bool showstoreDialog = CurrentProfile.ShowStoreDialog;
+                bool showStoreDialog = CurrentProfile.ShowStoreDialog;
                 for (int i = 0; i < descriptors.Length; i++)
                 {
                     Stream data = null;
@@ -1959,18 +1953,18 @@ namespace Telmevio.ArchiveXplorer
                     FileSystem.SaveStreamToFile(data, filePath);
                     AddFileRelatedMetadata(batchCollection, new FileInfo(filePath), Path.GetDirectoryName(filePath));
 
-                    if (showstoreDialog)
+                    if (showStoreDialog)
                     {
                         MetadataCollection newPresetFields;
                         FieldDialogResult result = ShowStoreDialog(batchCollection, descriptors.Length > 1, out newPresetFields);
-                        if (result == FieldDialogResult.OkAll || result == FieldDialogResult.OkIndividual)
+                        if (result == FieldDialogResult.CommitAll || result == FieldDialogResult.Commit)
                         {
-                            // OkAll stops further prompts, and OkIndividual asks again for the
+                            // CommitAll stops further prompts, and Commit asks again for the
                             // next file.
-                            showstoreDialog = result != FieldDialogResult.OkAll;
+                            showStoreDialog = result != FieldDialogResult.CommitAll;
                             presetFields = batchCollection = newPresetFields;
                         }
-                        if (result == FieldDialogResult.Skip) continue;
+                        if (result == FieldDialogResult.AbortCurrent) continue;
                         // Abort ends the loop, and the finally block still clears the temp files.
                         if (result == FieldDialogResult.Abort) return;
                     }
@@ -2076,12 +2070,12 @@ namespace Telmevio.ArchiveXplorer
                     {
                         MetadataCollection newPresetFields;
                         FieldDialogResult result = ShowStoreDialog(presetCollection, files.Count > 1, out newPresetFields);
-                        if (result == FieldDialogResult.OkAll || result == FieldDialogResult.OkIndividual)
+                        if (result == FieldDialogResult.CommitAll || result == FieldDialogResult.Commit)
                         {
-                            showStoreDialog = result != FieldDialogResult.OkAll;
+                            showStoreDialog = result != FieldDialogResult.CommitAll;
                             presetCollection = newPresetFields;
                         }
-                        if (result == FieldDialogResult.Skip)
+                        if (result == FieldDialogResult.AbortCurrent)
                         {
                             continue;
                         }
@@ -2118,7 +2112,7 @@ namespace Telmevio.ArchiveXplorer
                     util.DocuwareLoginToken = dms.GetLoginToken(true);
                 util.HostApplicationName = "ArchiveXplorer";
                 // The web dialog gets the basket id with a "b_" prefix.
-                WebInfusionBasketDialogResult result = util.ShowStoreViewDialog(documentIds, String.Format("b_{0}", basket.Guid), CurrentProfile.FileCabinetGuid, CurrentProfile.StoreDialogGuid);
+                WebInfusionResultType result = util.ShowStoreViewDialog(documentIds, String.Format("b_{0}", basket.Guid), CurrentProfile.FileCabinetGuid, CurrentProfile.StoreDialogGuid);
                 // A web dialog error is raised as an exception to the drop handler, which logs and
                 // shows it.
                 if (result == WebInfusionResultType.Error) throw new Exception();
@@ -2202,13 +2196,13 @@ namespace Telmevio.ArchiveXplorer
                     catch (Exception ex)
                     {
                         Log.Error(String.Format("Error renaming folder. Document {0}", document.DocumentId), ex);
-                        string s = String.Format(Properties.Resources.AXP_RenameFolder_ModifyIndexErrorMsg, document.DocumentId, ex.Message);
-                        DialogResult r = MessageBox.Show(s, Properties.Resources.AXP_RenameFolder_ModifyIndexTitle, MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Exclamation);
-                        if (r == DialogResult.Abort)
+                        string message = String.Format(Properties.Resources.AXP_RenameFolder_ModifyIndexErrorMsg, document.DocumentId, ex.Message);
+                        DialogResult answer = MessageBox.Show(message, Properties.Resources.AXP_RenameFolder_ModifyIndexTitle, MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Exclamation);
+                        if (answer == DialogResult.Abort)
                         {
                             break;
                         }
-                        if (r == DialogResult.Retry)
+                        if (answer == DialogResult.Retry)
                             i--;
                     }
                 }
@@ -2260,24 +2254,24 @@ namespace Telmevio.ArchiveXplorer
                         if (Path.GetExtension(item.FullPath).Equals(".zip", StringComparison.InvariantCultureIgnoreCase))
                             canEdit = false;
                         int defaultAction = GetDefaultAction(CurrentProfile.WebClientAvailable, canEdit);
-                        string VERB = "";
-                        // Other default values leave VERB empty, so nothing is executed.
+                        string verb = "";
+                        // Other default values leave verb empty, so nothing is executed.
                         switch (defaultAction)
                         {
                             case 0:
-                                VERB = "actionEdit";
+                                verb = "actionEdit";
                                 break;
                             case 1:
-                                VERB = "actionOpenWebClient";
+                                verb = "actionOpenWebClient";
                                 break;
                             case 5:
-                                VERB = "actionOpenWebResultList";
+                                verb = "actionOpenWebResultList";
                                 break;
                             case 6:
-                                VERB = "actionOpen";
+                                verb = "actionOpen";
                                 break;
                         }
-                        ExecuteMenuItem(new List<ArchiveXplorerItem> { item }, VERB, e.HWnd);
+                        ExecuteMenuItem(new List<ArchiveXplorerItem> { item }, verb, e.HWnd);
                     }
                 }
             }
@@ -2471,13 +2465,13 @@ namespace Telmevio.ArchiveXplorer
             List<string> recentLocations = GetRecentLocationsSetting();
             List<object> items = new List<object>();
 
-            bool getAllConfugurations = String.IsNullOrWhiteSpace(configName);
+            bool getAllConfigurations = String.IsNullOrWhiteSpace(configName);
             List<string> folders = new List<string>();
             // Top-level recent entries (one per config) are level 2. Single locations are
             // recomputed per entry below.
-            int level = getAllConfugurations ? 2 : 3;
+            int folderLevel = getAllConfigurations ? 2 : 3;
 
-            if (getAllConfugurations)
+            if (getAllConfigurations)
             {
                 // get recent sorted list of recent configNames
                 foreach (var item in recentLocations)
@@ -2510,11 +2504,11 @@ namespace Telmevio.ArchiveXplorer
                     // The level is the number of segments after the config name. Example: config
                     // "Cab" and folder "\Cab\2020\Jan" gives "\2020\Jan" and a level of 3, which
                     // GetChildren uses to decide between listing and jumping.
-                    level = folder.Substring(configName.Length).Split('\\').Length;
-                    items.Add(new ArchiveXplorerFolder(folder, configName, level, 0) { parentConfigName = SYSFOLDER_RECENT });
+                    folderLevel = folder.Substring(configName.Length).Split('\\').Length;
+                    items.Add(new ArchiveXplorerFolder(folder, configName, folderLevel, 0) { parentConfigName = SYSFOLDER_RECENT });
                 }
                 else
-                    items.Add(new ArchiveXplorerFolder(folder, SYSFOLDER_RECENT, level, 0));
+                    items.Add(new ArchiveXplorerFolder(folder, SYSFOLDER_RECENT, folderLevel, 0));
             }
 
             return items;
@@ -2524,8 +2518,6 @@ namespace Telmevio.ArchiveXplorer
         {
             try
             {
-                int maximumLocations = maxRecentLocation; // recent location of one profile
-
                 List<string> recentLocations = GetRecentLocationsSetting();
 
                 // A path already in the list is left where it is, not moved to the front. The list
@@ -2535,17 +2527,17 @@ namespace Telmevio.ArchiveXplorer
 
                 recentLocations.Insert(0, path);
                 //copy list
-                var searchResults = new List<string>(recentLocations.Cast<string>());
+                var copiedLocations = new List<string>(recentLocations);
 
                 // The first path segment is the profile (config) name. The limit applies per
                 // profile, not to the whole list.
-                string removeName = path.TrimStart('\\').Split('\\')[0]; // recent location of one profile
-                var searchQuery = searchResults.Where(li => li.TrimStart('\\').Split('\\')[0].Equals(removeName));
+                string profileName = path.TrimStart('\\').Split('\\')[0]; // recent location of one profile
+                var profileLocations = copiedLocations.Where(li => li.TrimStart('\\').Split('\\')[0].Equals(profileName));
                 // Only the newest entry was inserted. So at most one entry of this profile can
                 // exceed the limit, and removing the last match (the oldest) restores the count.
                 // Example: limit 3 with four entries for "Cab" drops the fourth.
-                if (searchQuery.Count() > maximumLocations)
-                    recentLocations.Remove(searchQuery.Last());
+                if (profileLocations.Count() > maxRecentLocation)
+                    recentLocations.Remove(profileLocations.Last());
 
                 SetRecentLocationsSettings(recentLocations);
             }
@@ -2717,12 +2709,12 @@ namespace Telmevio.ArchiveXplorer
         [Localizable(false)]
         private void Connect(IntPtr hWnd = default(IntPtr), ArchiveProfile customProfile = null)
         {
-            ArchiveProfile prf = CurrentProfile;
+            ArchiveProfile profile = CurrentProfile;
             if (customProfile != null)
-                prf = customProfile;
+                profile = customProfile;
             try
             {
-                if (prf == null)
+                if (profile == null)
                     return;
                 string errorMessage;
                 // The license is checked on every connect, before any server login.
@@ -2734,11 +2726,11 @@ namespace Telmevio.ArchiveXplorer
                 if (!Dms.IsConnected)
                 {
                     ShowWaitDialogDelayed(hWnd);
-                    Dms.DocuwareServer = prf.DocuwareServer;
-                    Dms.DocuwareServerPort = prf.DocuwarePort;
-                    Dms.UserName = prf.DocuwareUserName;
-                    Dms.Password = prf.DocuwarePassword;
-                    Dms.Organization = prf.DocuwareOrganization;
+                    Dms.DocuwareServer = profile.DocuwareServer;
+                    Dms.DocuwareServerPort = profile.DocuwarePort;
+                    Dms.UserName = profile.DocuwareUserName;
+                    Dms.Password = profile.DocuwarePassword;
+                    Dms.Organization = profile.DocuwareOrganization;
                     // Connection settings are taken from the profile only when no session exists.
                     // A live session keeps its first server.
                     Dms.Login("");
@@ -2751,8 +2743,8 @@ namespace Telmevio.ArchiveXplorer
             catch (Exception ex)
             {
                 // Errors starting with "401" are passed on as suppressed.
-                bool supress = ex.Message.StartsWith("401");
-                ExceptionHandler.HandleException(ex, false, false, supress);
+                bool suppress = ex.Message.StartsWith("401");
+                ExceptionHandler.HandleException(ex, false, false, suppress);
             }
             finally
             {
@@ -2874,7 +2866,7 @@ namespace Telmevio.ArchiveXplorer
             DocumentVersion version = new DocumentVersion();
             // The choice is fixed to append, so only the append branch below runs. A single prompt
             // asks before adding the pages.
-            DocumentChangedDialogResult choice = DocumentChangedDialogResult.dwcdrJustAppend;
+            DocumentChangedDialogResult choice = DocumentChangedDialogResult.Append;
             bool promptAppend = true;
             Document document = Dms.GetDocumentFromFileCabinet(profile.FileCabinetGuid, documentId);
             List<string> allFiles = new List<string>(document.Files);
@@ -2882,21 +2874,21 @@ namespace Telmevio.ArchiveXplorer
             allFiles.Add(files[0]);
             if (!String.IsNullOrWhiteSpace(profile.FileExtensionField))
                 document.MetadataList.SetValue(profile.FileExtensionField, DocuwareProxyBase.GetVirtualExtension(document.Files), false);
-            if (choice == DocumentChangedDialogResult.dwcdrNewVersion)
+            if (choice == DocumentChangedDialogResult.NewVersion)
             {
                 document.Files = new List<string>() { files[0] };
                 Dms.StoreDocumentVersion(profile.FileCabinetGuid, document, version);
                 Win32.RefreshWindow();
             }
 
-            if (choice == DocumentChangedDialogResult.dwcdrDocumentChanged)
+            if (choice == DocumentChangedDialogResult.Overwrite)
             {
                 document.Files = new List<string>() { files[0] };
                 Dms.UpdateDocument(profile.FileCabinetGuid, document, UpdateMode.dwmReplace);
                 Win32.RefreshWindow();
             }
 
-            if (choice == DocumentChangedDialogResult.dwcdrJustAppend)
+            if (choice == DocumentChangedDialogResult.Append)
             {
                 if (
                     !promptAppend ||

@@ -1,4 +1,3 @@
-using Telmevio.ArchiveXplorer;
 using Telmevio.ArchiveXplorer.Properties;
 using Telmevio.ArchiveXplorer.WatchDog;
 using Telmevio.Common;
@@ -124,8 +123,8 @@ public class ArchiveXplorerItem : NSEItem
 			_dataList = IndexData.Split('|');
 		// A trailing '|' leaves an empty last element; it is skipped so the pair loop does not
 		// start a key with no value after it.
-		var old = IndexData.EndsWith("|") ? 1 : 0;
-		for (var i = 0; i < _dataList.Length - old; i+= 2)
+		var trailingEmpty = IndexData.EndsWith("|") ? 1 : 0;
+		for (var i = 0; i < _dataList.Length - trailingEmpty; i+= 2)
 		{
 			if (_dataList[i].Equals(key, StringComparison.InvariantCultureIgnoreCase))
 				return _dataList[i + 1];
@@ -184,12 +183,12 @@ public class ArchiveXplorerItem : NSEItem
         if (DocId == 0)
             return string.Empty;
 
-        var id = ArchiveXplorerFolder.Dms.GetDocumentFulltext(CurrentProfile.FileCabinetGuid, DocId);
+        var fulltext = ArchiveXplorerFolder.Dms.GetDocumentFulltext(CurrentProfile.FileCabinetGuid, DocId);
 
-        if (string.IsNullOrWhiteSpace(id))
-            id = Resources.AXP_NoFulltextAvailable;
+        if (string.IsNullOrWhiteSpace(fulltext))
+            fulltext = Resources.AXP_NoFulltextAvailable;
 
-        return id;
+        return fulltext;
     }
 
 	[Localizable(false)]
@@ -439,9 +438,9 @@ public class ArchiveXplorerItem : NSEItem
 		}
 	    if (column.Index == 2)
 		{
-		    var s1 = Utils.GetFileTypeFromExtension(GetDataValue("DW_FEX"));
-		    var s2 = Utils.GetFileTypeFromExtension(archiveXplorerItem.GetDataValue("DW_FEX"));
-			return s1.CompareTo(s2);
+		    var fileType1 = Utils.GetFileTypeFromExtension(GetDataValue("DW_FEX"));
+		    var fileType2 = Utils.GetFileTypeFromExtension(archiveXplorerItem.GetDataValue("DW_FEX"));
+			return fileType1.CompareTo(fileType2);
 		}
 		if (column.Index > 2 && column.Index < CurrentProfile.Columns.Count + 3)
 		{
@@ -503,12 +502,10 @@ public class ArchiveXplorerItem : NSEItem
 
 	public override Stream GetStream()
 	{
-		Stream stream = null;        
 		var tempFile = ArchiveXplorerFolder.DownloadFileFromDocuWare(this, true, ConfigName, CurrentProfile.FileCabinetGuid);
 		if (string.IsNullOrEmpty(tempFile)) return null;
 		ArchiveXplorerFolder.Log.Debug(tempFile);
-		stream = File.OpenRead(tempFile);
-		return stream;
+		return File.OpenRead(tempFile);
 	}
 
 	MemoryStream StreamToMemory(string path)
@@ -565,15 +562,15 @@ public class ArchiveXplorerItem : NSEItem
 	{
 		// The dialog type is guessed from words in the foreground window title, so it depends on
 		// the UI language of that window.
-		var str = Win32.GetWindowText(hWnd).ToLower();
-		foreach (var s1 in Utils.OpenDialogWordList)
+		var title = Win32.GetWindowText(hWnd).ToLower();
+		foreach (var openWord in Utils.OpenDialogWordList)
 		{
-			if (str.IndexOf(s1) == -1) continue;
+			if (title.IndexOf(openWord) == -1) continue;
 			return CommonDialogType.CommonDialogType_Open;
 		}
-		foreach (var s2 in Utils.SaveDialogWordList)
+		foreach (var saveWord in Utils.SaveDialogWordList)
 		{
-			if (str.IndexOf(s2) == -1) continue;
+			if (title.IndexOf(saveWord) == -1) continue;
 			return CommonDialogType.CommonDialogType_Save;
 		}
 		return CommonDialogType.CommonDialogType_None;
@@ -589,21 +586,21 @@ public class ArchiveXplorerItem : NSEItem
 		for (var i = 0; i < CurrentProfile.Tree.Count; i++)
 		{
 			var field = CurrentProfile.Tree[i];
-			var obj = document.MetadataList[field].FieldValue;
-			if (!string.IsNullOrWhiteSpace(obj))
+			var value = document.MetadataList[field].FieldValue;
+			if (!string.IsNullOrWhiteSpace(value))
 			{
-				path = path + obj + "\\";
+				path = path + value + "\\";
 				continue;
 			}
 			if (!CurrentProfile.ShowEmptyFolders)
 				continue;
 			// With empty folders shown, an empty level adds "*" only when the tree item two
 			// positions on has a value.
-			var str = CurrentProfile.GetTreeItem(i + 2);
-			if (str == null)
+			var nextTreeItem = CurrentProfile.GetTreeItem(i + 2);
+			if (nextTreeItem == null)
 				continue;
-			var val = document.MetadataList[str].FieldValue;
-			if (!string.IsNullOrWhiteSpace(val))
+			var nextValue = document.MetadataList[nextTreeItem].FieldValue;
+			if (!string.IsNullOrWhiteSpace(nextValue))
 				path += "*\\";
 		}
 		return path;

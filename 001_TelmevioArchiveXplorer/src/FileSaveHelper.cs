@@ -1,4 +1,3 @@
-using Telmevio.ArchiveXplorer;
 using Telmevio.ArchiveXplorer.WatchDog;
 using Telmevio.Docuware.Dialogs;
 using log4net;

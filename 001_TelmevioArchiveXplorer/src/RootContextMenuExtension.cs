@@ -2,7 +2,6 @@ using System;
 using System.Windows.Forms;
 using System.Runtime.InteropServices;
 using LogicNP.EZShellExtensions;
-using Telmevio.ArchiveXplorer;
 using Telmevio.Common;
 using Telmevio.Docuware;
 using Microsoft.Win32;
@@ -32,9 +31,9 @@ namespace Telmevio.ArchiveXplorer
             var emptyLine = e.Menu.AddItem("");
             emptyLine.Separator = true;
             string appName = "ArchiveXplorer";
-            ShellMenuItem rsitem = e.Menu.AddItem(string.Format(Resources.AXP_RootContextMenu_RefreshSettings, appName), "refreshsettings", string.Empty);
+            e.Menu.AddItem(string.Format(Resources.AXP_RootContextMenu_RefreshSettings, appName), "refreshsettings", string.Empty);
 
-            ShellMenuItem dcitem = e.Menu.AddItem(Resources.AXP_RootContextMenu_Disconnect, "disconnect", string.Empty);
+            e.Menu.AddItem(Resources.AXP_RootContextMenu_Disconnect, "disconnect", string.Empty);
         }
 
         protected override bool OnExecuteMenuItem(ExecuteItemEventArgs e)

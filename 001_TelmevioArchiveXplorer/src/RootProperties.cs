@@ -60,11 +60,11 @@ namespace Telmevio.ArchiveXplorer
             this.lvProp});
             this.Name = "AssemblyInfo";
             this.Text = "AssemblyInfo";
-            this.Load += new System.EventHandler(this.XYZPropertySheetExtension_Load);
+            this.Load += new System.EventHandler(this.RootProperties_Load);
             this.ResumeLayout(false);
         }
 
-        private void XYZPropertySheetExtension_Load(object sender, EventArgs e)
+        private void RootProperties_Load(object sender, EventArgs e)
         {
             try
             {
