@@ -161,8 +161,7 @@ namespace Telmevio.ArchiveXplorer
             {
                 _files = new List<WatcherInfo>();
                 var axSyncFilesToRenameForNewFormat = Directory
-                    .GetFiles(_path, "*.axsyncr", SearchOption.TopDirectoryOnly)
-                    .Select(file => file);
+                    .GetFiles(_path, "*.axsyncr", SearchOption.TopDirectoryOnly);
 
                 foreach (var file in axSyncFilesToRenameForNewFormat)
                 {
@@ -173,21 +172,20 @@ namespace Telmevio.ArchiveXplorer
                 }
             }
 
-            var axSyncrFiles = Directory
-                .GetFiles(_path, "*.axsync", SearchOption.TopDirectoryOnly)
-                .Select(file => file);
+            var axSyncFiles = Directory
+                .GetFiles(_path, "*.axsync", SearchOption.TopDirectoryOnly);
             
-            foreach (var axSyncrFile in axSyncrFiles)
+            foreach (var axSyncFile in axSyncFiles)
             {
                 // The file text, without surrounding whitespace, is the document path.
-                var content = File.ReadAllText(axSyncrFile).Trim();
+                var content = File.ReadAllText(axSyncFile).Trim();
 
                 if (File.Exists(content))
                 {
                     // Claiming a marker appends "r", e.g. "a.axsync" becomes "a.axsyncr"; the
                     // renamed file is deleted once the document disappears.
-                    var reSyncrFileName = axSyncrFile + "r";
-                    var watcherInfo = new WatcherInfo(content, reSyncrFileName);
+                    var reSyncFileName = axSyncFile + "r";
+                    var watcherInfo = new WatcherInfo(content, reSyncFileName);
 
                     // List.Contains uses reference equality here, since WatcherInfo does not
                     // override Equals, so a document requested again is added and reported as
@@ -199,13 +197,13 @@ namespace Telmevio.ArchiveXplorer
                     }
 
                     //Rename file to axsyncr (if it exists, overwrite)
-                    if (File.Exists(reSyncrFileName))
-                        File.Delete(reSyncrFileName);
+                    if (File.Exists(reSyncFileName))
+                        File.Delete(reSyncFileName);
 
                     // Moving the marker away keeps the next scan from picking up the same request.
-                    File.Move(axSyncrFile, reSyncrFileName);
+                    File.Move(axSyncFile, reSyncFileName);
                 }
-                else File.Delete(axSyncrFile); //The content file isn't there, just delete the sync request file
+                else File.Delete(axSyncFile); //The content file isn't there, just delete the sync request file
             }
         }
 
@@ -358,32 +356,32 @@ namespace Telmevio.ArchiveXplorer
 
                 foreach (var created in _createdFiles.Keys)
                 {
-                    string ignore;
+                    string fullPath;
 
                     // Keys is a snapshot; removing before raising lets a new entry for the same
                     // path be queued again during the handler.
-                    _createdFiles.TryRemove(created, out ignore);
-                    OnCreated(ignore);
+                    _createdFiles.TryRemove(created, out fullPath);
+                    OnCreated(fullPath);
                 }
 
                 Thread.Sleep(100);
 
                 foreach (var deleted in _deletedFiles.Keys)
                 {
-                    string ignore;
+                    string fullPath;
 
-                    _deletedFiles.TryRemove(deleted, out ignore);
-                    OnDeleted(ignore);
+                    _deletedFiles.TryRemove(deleted, out fullPath);
+                    OnDeleted(fullPath);
                 }
 
                 Thread.Sleep(100);
 
                 foreach (var changed in _changedFiles.Keys)
                 {
-                    string ignore;
+                    string fullPath;
 
-                    _changedFiles.TryRemove(changed, out ignore);
-                    OnChanged(ignore);
+                    _changedFiles.TryRemove(changed, out fullPath);
+                    OnChanged(fullPath);
                 }
             }
         }

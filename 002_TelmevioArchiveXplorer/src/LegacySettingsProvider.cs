@@ -66,10 +66,10 @@ namespace Telmevio.ArchiveXplorer
       var names = new Dictionary<string, string>();
       _settings = new Settings("ArchivExplorer");
 
-      var lines = _settings.GetSetting("SETTINGS", "General");
+      var entryNames = _settings.GetSetting("SETTINGS", "General");
       // SETTINGS holds a semicolon-separated list of entry names. Each one is looked up in
       // ConfigurationNames, and entries with a blank lookup get no profile.
-      var profileList = lines.Split(';');
+      var profileList = entryNames.Split(';');
       foreach (var internalConfigName in profileList)
       {
         var configName = _settings.GetSetting(internalConfigName, "ConfigurationNames");
@@ -80,10 +80,10 @@ namespace Telmevio.ArchiveXplorer
 
       // The ConfigurationNames value selects the section the options are read from, while the
       // profile is named by the SETTINGS entry.
-      foreach (var configName in names)
+      foreach (var entry in names)
       {
-        var profile = CreateArchiveProfile(configName.Value);
-        profile.Name = configName.Key;
+        var profile = CreateArchiveProfile(entry.Value);
+        profile.Name = entry.Key;
         _profiles.Add(profile);
       }
 

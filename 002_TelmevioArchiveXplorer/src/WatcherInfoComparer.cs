@@ -19,9 +19,7 @@ namespace Telmevio.ArchiveXplorer
             if (fi == null)
                 return 0;
 
-            int hashProductName = fi.FullName == null ? 0 : StringComparer.InvariantCultureIgnoreCase.GetHashCode(fi.FullName);
-
-            return hashProductName;
+            return fi.FullName == null ? 0 : StringComparer.InvariantCultureIgnoreCase.GetHashCode(fi.FullName);
         }
     }
 }
