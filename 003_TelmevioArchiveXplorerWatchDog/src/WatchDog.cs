@@ -532,7 +532,7 @@ namespace Telmevio.ArchiveXplorer.WatchDog
 
         // Without versioning, every change becomes an update with no dialog; with versioning,
         // closing the dialog with anything but OK discards the change.
-        DocumentChangedDialogResult result = versioningEnabled ? DocumentChangedDialogResult.Discard : DocumentChangedDialogResult.UpdateDocument;
+        DocumentChangedDialogResult result = versioningEnabled ? DocumentChangedDialogResult.None : DocumentChangedDialogResult.Overwrite;
 
         if (versioningEnabled)
         {
@@ -548,7 +548,7 @@ namespace Telmevio.ArchiveXplorer.WatchDog
         document.Files = new List<string> {documentFullPath};
 
         // No Version (Data changed, Document NOT changed [.dat or .ixx file])
-        if (result == DocumentChangedDialogResult.UpdateDocument)
+        if (result == DocumentChangedDialogResult.Overwrite)
         {
           // A conflict is only logged; the update still goes ahead and overwrites the newer DMS
           // state.
@@ -558,8 +558,8 @@ namespace Telmevio.ArchiveXplorer.WatchDog
                              document.ModificationDate, syncFileInfo.LastWriteTime);
           }
 
-          // Version: UpdateDocument
-          if (result == DocumentChangedDialogResult.UpdateDocument)
+          // Version: Overwrite
+          if (result == DocumentChangedDialogResult.Overwrite)
           {
             _Log.DebugFormat("Update existing document");
 
@@ -577,7 +577,7 @@ namespace Telmevio.ArchiveXplorer.WatchDog
               _Log.Error("Unlock before UpdateDocument(): " + ex.Message);
             }
 
-            var r = DmsProxy.UpdateDocument(fileCabinetGuid, document, UpdateMode.VersionFileOnly);
+            DmsProxy.UpdateDocument(fileCabinetGuid, document, UpdateMode.VersionFileOnly);
 
             if (recreateLock)
             {
@@ -596,7 +596,7 @@ namespace Telmevio.ArchiveXplorer.WatchDog
         }
 
         // Version create new version
-        if (result == DocumentChangedDialogResult.StoreVersion)
+        if (result == DocumentChangedDialogResult.NewVersion)
         {
           _Log.DebugFormat("Create new Version for document");
           int newDocId = DmsProxy.StoreDocumentVersion(fileCabinetGuid, document, newDocumentVersion);
@@ -612,7 +612,7 @@ namespace Telmevio.ArchiveXplorer.WatchDog
 
         // Version: Multifile / NewData / New Version - no supported, we only work with images...
         // Create new version with new metadata: No, just images!
-        if (result == DocumentChangedDialogResult.StoreMultifile)
+        if (result == DocumentChangedDialogResult.NewDocument)
         {
           MessageBox.Show("Document Change, create a new document. Unsupported!!!");
         }
@@ -1104,7 +1104,7 @@ namespace Telmevio.ArchiveXplorer.WatchDog
     /// <param name="currentVersion">The current version of the file</param>
     /// <param name="dialogMode">the mode in which to show the dialog (changed or new file)</param>
     /// <returns>The dialog result</returns>
-    public DocumentChangedDialogResult ShowFileChangedDialog(string filename, ref DocumentVersion currentVersion, DocumentChangedDialogMode dialogMode = DocumentChangedDialogMode.DocumentChanged)
+    public DocumentChangedDialogResult ShowFileChangedDialog(string filename, ref DocumentVersion currentVersion, DocumentChangedDialogMode dialogMode = DocumentChangedDialogMode.Version)
     {
       DocumentVersion newVersion = null;
 
@@ -1116,18 +1116,18 @@ namespace Telmevio.ArchiveXplorer.WatchDog
         newVersion.Increment(DocumentVersion.Incrementation.Major);
       }
 
-      using (var v = currentVersion == null ? new DocumentChangedDialog() : 
+      using (var dialog = currentVersion == null ? new DocumentChangedDialog() : 
                                               new DocumentChangedDialog(currentVersion, newVersion, dialogMode))
       {
-        v.StartPosition = FormStartPosition.CenterScreen;
-        v.FileName = Path.GetFileName(filename);
+        dialog.StartPosition = FormStartPosition.CenterScreen;
+        dialog.FileName = Path.GetFileName(filename);
 
-        var result = v.ShowDialog();
+        var result = dialog.ShowDialog();
         // The ref argument is replaced with whatever the dialog holds, even when the dialog is
         // cancelled.
-        currentVersion = v.NewVersion;
+        currentVersion = dialog.NewVersion;
 
-        return result == DialogResult.OK ? v.Result : DocumentChangedDialogResult.Discard;
+        return result == DialogResult.OK ? dialog.Result : DocumentChangedDialogResult.None;
       }
     }
 
