@@ -10,18 +10,18 @@ Public Class Settings
 
     Private Sub InitializeConfigFile()
         ' Pfaddaten zusammenstellen und Werte klären
-        Dim Path As New System.Text.StringBuilder
-        Path.Append(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Path.Append("\")
-        Path.Append("ArchivExplorer")
+        Dim configPath As New System.Text.StringBuilder
+        configPath.Append(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
+        configPath.Append("\")
+        configPath.Append("ArchivExplorer")
         ' File.Open does not create folders, so the folder must exist first.
-        If Not IO.Directory.Exists(Path.ToString) Then
-            IO.Directory.CreateDirectory(Path.ToString)
+        If Not IO.Directory.Exists(configPath.ToString) Then
+            IO.Directory.CreateDirectory(configPath.ToString)
         End If
 
-        Path.Append("\")
-        Path.Append("ArchivExplorer.config")
-        configFileName = Path.ToString
+        configPath.Append("\")
+        configPath.Append("ArchivExplorer.config")
+        configFileName = configPath.ToString
 
         ' An existing file is kept as it is.
         If Not IO.File.Exists(configFileName) Then
@@ -48,12 +48,12 @@ Public Class Settings
 
         xmlDocument.Load(configFileName)
 
-        Dim selectSingleNode As Xml.XmlNode
+        Dim settingNode As Xml.XmlNode
         ' The key goes through XPathLiteral so quotes cannot break the query. The section name is
         ' inserted as is and must be a valid element name.
-        selectSingleNode = xmlDocument.DocumentElement.SelectSingleNode("/configuration/appSettings/" & config & "/setting[@name=" & XPathLiteral(key) & "]")
-        If selectSingleNode IsNot Nothing Then
-            Return selectSingleNode.Attributes.GetNamedItem("value").Value
+        settingNode = xmlDocument.DocumentElement.SelectSingleNode("/configuration/appSettings/" & config & "/setting[@name=" & XPathLiteral(key) & "]")
+        If settingNode IsNot Nothing Then
+            Return settingNode.Attributes.GetNamedItem("value").Value
         Else
             ' A missing setting and an empty value both give "".
             Return ""

@@ -134,7 +134,6 @@ Public Class fDetails
             Dim i As Int32
             Dim s As String
             For Each s In myArray
-                i = -1
                 ' Looked up by DB name but selected in the display list; this depends on the lists
                 ' staying aligned. A name not found gives -1, no selection, and addToTree exits.
                 ' An empty Tree splits to one "" entry that normally matches nothing.
@@ -147,14 +146,12 @@ Public Class fDetails
             Dim myColumnArray() As String = Split(myConfig.Columns, ",")
             Dim j As Int32
             For Each s In myColumnArray
-                j = -1
                 j = _ArchivFieldsDB.Items.IndexOf(s)
                 _ArchivFields.SelectedIndex = j
                 addToColumn()
             Next
             ' File Name laden
             If (myConfig.FileName <> "") Then
-                i = -1
                 i = _ArchivFieldsDB.Items.IndexOf(myConfig.FileName)
                 _ArchivFields.SelectedIndex = i
                 AddFileName()
@@ -204,35 +201,33 @@ Public Class fDetails
 
             ' Stored codes map to _defaultClick indices: 6→0, 0→1, 1→2, 5→3. Codes 2, 3, 4 and any
             ' unlisted number fall back to index 0. SaveSettings writes the inverse mapping.
-            Dim myStr As String = myConfig.defualtClick
+            Dim myStr As String = myConfig.defaultClick
             If IsNumeric(myStr) Then
-                Dim temp As Integer = 0
+                Dim index As Integer = 0
                 Select Case CInt(myStr)
                     Case 0
-                        temp = 1
+                        index = 1
                     Case 1
-                        temp = 2
+                        index = 2
                     Case 2, 3, 4
-                        temp = 0
+                        index = 0
                     Case 5
-                        temp = 3
+                        index = 3
                     Case 6
-                        temp = 0
+                        index = 0
                 End Select
-                _defaultClick.SelectedIndex = temp
+                _defaultClick.SelectedIndex = index
             End If
 
             ' No handler links _perfAnnoCbx to its DB list or text box, so both are set directly
             ' here.
             If Not myConfig.AnnotationField = "" Then
-                i = -1
                 i = _perfAnnoDBcbx.Items.IndexOf(myConfig.AnnotationField)
                 _perfAnnoCbx.SelectedIndex = i
                 _perfAnnoText.Text = myConfig.AnnotationField
             End If
 
             If Not myConfig.ExtensionField = "" Then
-                i = -1
                 i = _perfExtDBcbx.Items.IndexOf(myConfig.ExtensionField)
                 _perfExtCbx.SelectedIndex = i
                 _perfExtText.Text = myConfig.ExtensionField
@@ -589,27 +584,27 @@ Public Class fDetails
         If sender.name.ToString.EndsWith("DB") = True Then
             ' TrimEnd strips every trailing 'D' and 'B', not the suffix as a unit. A base name
             ' ending in uppercase D or B would therefore not be found.
-            Dim i As ComboBox = _FilePropsGroup.Controls.Item(sender.name.ToString.TrimEnd("DB".ToCharArray))
-            Dim j As ComboBox = sender
+            Dim partner As ComboBox = _FilePropsGroup.Controls.Item(sender.name.ToString.TrimEnd("DB".ToCharArray))
+            Dim changed As ComboBox = sender
             ' This raises the partner's SelectedIndexChanged once more, but setting the same index
             ' there raises no further event, so the loop stops.
-            i.SelectedIndex = j.SelectedIndex
+            partner.SelectedIndex = changed.SelectedIndex
         Else
-            Dim i As ComboBox = _FilePropsGroup.Controls.Item(sender.name & "DB")
-            Dim j As ComboBox = sender
-            i.SelectedIndex = j.SelectedIndex
+            Dim partner As ComboBox = _FilePropsGroup.Controls.Item(sender.name & "DB")
+            Dim changed As ComboBox = sender
+            partner.SelectedIndex = changed.SelectedIndex
         End If
     End Sub
 
     Private Sub ComboChangedMisc(sender As System.Object, e As System.EventArgs) Handles _propRandomDB.SelectedIndexChanged, _propRandom.SelectedIndexChanged
         If sender.name.ToString.EndsWith("DB") = True Then
-            Dim i As ComboBox = _MiscPropGroup.Controls.Item(sender.name.ToString.TrimEnd("DB".ToCharArray))
-            Dim j As ComboBox = sender
-            i.SelectedIndex = j.SelectedIndex
+            Dim partner As ComboBox = _MiscPropGroup.Controls.Item(sender.name.ToString.TrimEnd("DB".ToCharArray))
+            Dim changed As ComboBox = sender
+            partner.SelectedIndex = changed.SelectedIndex
         Else
-            Dim i As ComboBox = _MiscPropGroup.Controls.Item(sender.name & "DB")
-            Dim j As ComboBox = sender
-            i.SelectedIndex = j.SelectedIndex
+            Dim partner As ComboBox = _MiscPropGroup.Controls.Item(sender.name & "DB")
+            Dim changed As ComboBox = sender
+            partner.SelectedIndex = changed.SelectedIndex
         End If
     End Sub
 
@@ -678,7 +673,7 @@ Public Class fDetails
             Case 3
                 myDefaultClick = 5
         End Select
-        myConfig.defualtClick = myDefaultClick
+        myConfig.defaultClick = myDefaultClick
         myConfig.propAccess = _PropAccessDB.Text
         myConfig.propCreate = _PropCreateDB.Text
         myConfig.propExt = _PropTypeDB.Text

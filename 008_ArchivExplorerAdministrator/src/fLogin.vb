@@ -2,7 +2,7 @@ Public Class fLogin
 
     Dim isoLang As Byte = fMain.isoLang
     Friend sPassword As String
-    Dim i As Integer = 0
+    Dim failedAttempts As Integer = 0
 
     Friend Sub New(ByVal sPass As String)
 
@@ -21,9 +21,9 @@ Public Class fLogin
 
             MessageBox.Show(IIf(isoLang = 1, "The password is incorrect", "Das eingegebene Passwort ist falsch"), "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
-            i += 1
+            failedAttempts += 1
 
-            If i = 3 Then
+            If failedAttempts = 3 Then
                 MessageBox.Show(IIf(isoLang = 1, "You have entered the wrong password 3 times. Please try again later.", "Sie haben das Passwort 3 mal falsch eingegeben. Bitte versuchen Sie es später erneut"), "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End
             End If

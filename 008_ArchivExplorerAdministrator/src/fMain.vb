@@ -63,7 +63,7 @@ Public Class fMain
         Public bTurboMode As Boolean
         Public ExtensionField As String
         Public AnnotationField As String
-        Public defualtClick As String
+        Public defaultClick As String
         Public bHideSystem As Boolean
 
         Public propCreate As String
@@ -345,8 +345,8 @@ Public Class fMain
         Dim sBase64 As String = myS.GetSetting("CONFIDENT", "General")
         If sBase64 <> "" Then
             If mCrypt.QuickDecrypt(sBase64) <> "" Then
-                Dim l As New fLogin(sBase64)
-                l.ShowDialog()
+                Dim login As New fLogin(sBase64)
+                login.ShowDialog()
             End If
         End If
 
@@ -378,13 +378,11 @@ Public Class fMain
 
         If (_DWServer.TextLength > 0) And (_DWOrg.TextLength > 0) Then
             Try
-                Dim sUser As String = _User.Text
-                Dim sPass As String = _Pass.Text
                 Dim platformUri = BuildPlatformUri(_DWServer.Text)
                 If _UseWinAuth.Checked Then
                     serviceCon = ServiceConnection.CreateWithWindowsAuthentication(platformUri, System.Net.CredentialCache.DefaultCredentials)
                 Else
-                    serviceCon = ServiceConnection.Create(platformUri, sUser, sPass, _DWOrg.Text)
+                    serviceCon = ServiceConnection.Create(platformUri, _User.Text, _Pass.Text, _DWOrg.Text)
                 End If
 
                 If isoLang = 1 Then
@@ -411,24 +409,22 @@ Public Class fMain
     End Sub
 
     Private Function ConnectDW() As Boolean
-        Dim temp As String = _LicStatus.Text
+        Dim previousStatus As String = _LicStatus.Text
         _LicStatus.Text = IIf(isoLang = 1, "Connectng to DocuWare", "Stelle Verbindung zu DocuWare her...")
         Refresh()
         Try
-            Dim sUser As String = _User.Text
-            Dim sPass As String = _Pass.Text
             Dim platformUri = BuildPlatformUri(_DWServer.Text)
             If _UseWinAuth.Checked Then
                 serviceCon = ServiceConnection.CreateWithWindowsAuthentication(platformUri, System.Net.CredentialCache.DefaultCredentials)
             Else
-                serviceCon = ServiceConnection.Create(platformUri, sUser, sPass, _DWOrg.Text)
+                serviceCon = ServiceConnection.Create(platformUri, _User.Text, _Pass.Text, _DWOrg.Text)
             End If
             Return True
         Catch ex As Exception
             MessageBox.Show(ex.Message, IIf(isoLang = 1, "Connection to DocuWare", "Verbindung mit DocuWare"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         Finally
-            _LicStatus.Text = temp
+            _LicStatus.Text = previousStatus
         End Try
     End Function
 
@@ -478,7 +474,7 @@ Public Class fMain
                 newC.ExtensionField = myC.ExtensionField
                 newC.bHideSystem = myC.bHideSystem
                 newC.bTurboMode = myC.bTurboMode
-                newC.defualtClick = myC.defualtClick
+                newC.defaultClick = myC.defaultClick
                 newC.propAccess = myC.propAccess
                 newC.propCreate = myC.propCreate
                 newC.propExt = myC.propExt
@@ -601,7 +597,7 @@ Public Class fMain
         End Try
 
 
-        Dim temp As String = _LicStatus.Text
+        Dim previousStatus As String = _LicStatus.Text
         If isoLang = 1 Then
             _LicStatus.Text = "Restarting Windows Explorer..."
         Else
@@ -649,7 +645,7 @@ Public Class fMain
             MessageBox.Show(ex.Message, "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
-        _LicStatus.Text = temp
+        _LicStatus.Text = previousStatus
     End Sub
 
     Private Sub _ButtonUnReg_Click(sender As Object, e As EventArgs) Handles _ButtonUnReg.Click
@@ -658,7 +654,7 @@ Public Class fMain
     End Sub
 
     Private Sub UnReg()
-        Dim temp As String = _LicStatus.Text
+        Dim previousStatus As String = _LicStatus.Text
         _LicStatus.Text = "Starte Windows Explorer neu..."
         Try
             Dim s_Path As String = My.Application.Info.DirectoryPath & "\"
@@ -684,7 +680,7 @@ Public Class fMain
             MessageBox.Show(ex.Message, "ArchivExplorer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
-        _LicStatus.Text = temp
+        _LicStatus.Text = previousStatus
     End Sub
 
     Private Sub LoadFromFile()
@@ -747,7 +743,7 @@ Public Class fMain
                 config.ExtensionField = myS.GetSetting("EXTENSIONFIELD", configName)
                 config.AnnotationField = myS.GetSetting("ANNOTATIONFIELD", configName)
                 config.bTurboMode = myS.GetSetting("TURBOMODE", configName).ToLower.Contains("true")
-                config.defualtClick = myS.GetSetting("DEFAULTCLICK", configName)
+                config.defaultClick = myS.GetSetting("DEFAULTCLICK", configName)
                 config.propCreate = myS.GetSetting("PROPERTYCREATIONDATE", configName)
                 config.propMod = myS.GetSetting("PROPERTYMODIFIEDDATE", configName)
                 config.propAccess = myS.GetSetting("PROPERTYACCESSDATE", configName)
@@ -821,7 +817,7 @@ Public Class fMain
                 myS.SaveSetting("ANNOTATIONFIELD", myC.AnnotationField, mySubKey)
 
                 myS.SaveSetting("TURBOMODE", myC.bTurboMode, mySubKey)
-                myS.SaveSetting("DEFAULTCLICK", myC.defualtClick, mySubKey)
+                myS.SaveSetting("DEFAULTCLICK", myC.defaultClick, mySubKey)
                 myS.SaveSetting("PROPERTYCREATIONDATE", myC.propCreate, mySubKey)
                 myS.SaveSetting("PROPERTYMODIFIEDDATE", myC.propMod, mySubKey)
                 myS.SaveSetting("PROPERTYACCESSDATE", myC.propAccess, mySubKey)
@@ -862,7 +858,7 @@ Public Class fMain
 
                 If MessageBox.Show(SaveQuestion, IIf(isoLang = 1, "Restart Explorer", "Explorer neu starten"), _
                                    MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                    Dim temp As String = _LicStatus.Text
+                    Dim previousStatus As String = _LicStatus.Text
                     If isoLang = 1 Then
                         _LicStatus.Text = "Restarting windows explorer..."
                     Else
@@ -881,7 +877,7 @@ Public Class fMain
                     Catch ex As Exception
 
                     End Try
-                    _LicStatus.Text = temp
+                    _LicStatus.Text = previousStatus
                 End If
             End If
             If isoLang = 1 Then
@@ -923,7 +919,7 @@ Public Class fMain
 
                 If MessageBox.Show(SaveQuestion, IIf(isoLang = 1, "Restart Explorer", "Explorer neu starten"), _
                                    MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                    Dim temp As String = _LicStatus.Text
+                    Dim previousStatus As String = _LicStatus.Text
                     If isoLang = 1 Then
                         _LicStatus.Text = "Restarting windows explorer..."
                     Else
@@ -937,7 +933,7 @@ Public Class fMain
                     Catch
 
                     End Try
-                    _LicStatus.Text = temp
+                    _LicStatus.Text = previousStatus
                 End If
             End If
             End
