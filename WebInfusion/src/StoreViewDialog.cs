@@ -251,7 +251,7 @@ namespace Telmevio.WebInfusion
         public void Completed(params object[] args)
         {
             // A result of 0 means no store was reported, so the dialog closes with Cancel, which
-            // maps to ResultType.Cancelled.
+            // maps to ResultType.Canceled.
             DialogResult= _storedDocumentId!=0? DialogResult.OK:DialogResult.Cancel;
             Close();
         }
@@ -267,7 +267,7 @@ namespace Telmevio.WebInfusion
 
         public ResultType Show(string requestUri)
         {
-            var result = ResultType.Complete;
+            var result = ResultType.Completed;
 
             try
             {
@@ -277,8 +277,8 @@ namespace Telmevio.WebInfusion
             }
             catch
             {
-                // Any exception from navigating or showing the dialog is reported as Aborted.
-                result = ResultType.Aborted;
+                // Any exception from navigating or showing the dialog is reported as Error.
+                result = ResultType.Error;
             }
 
             return result;
@@ -309,16 +309,15 @@ namespace Telmevio.WebInfusion
             switch (dialogResult)
             {
                 case DialogResult.Cancel:
-                    return ResultType.Cancelled;
+                    return ResultType.Canceled;
 
                 case DialogResult.OK:
-                    return ResultType.Complete;
+                    return ResultType.Completed;
 
                 case DialogResult.Abort:
-                    return ResultType.Aborted;
+                    return ResultType.Error;
 
-                // Any other DialogResult maps to ResultType.Completed, the same value as the
-                // Complete used for OK.
+                // Any other DialogResult maps to ResultType.Completed, as OK does.
                 default:
                     return ResultType.Completed;
             }
