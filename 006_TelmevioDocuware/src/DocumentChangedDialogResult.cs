@@ -18,10 +18,7 @@ namespace Telmevio.Docuware
         /// <summary>
         /// Shows the Version Append dialog.
         /// </summary>
-        VersionAppend,
-
-        // The name the WatchDog uses.
-        DocumentChanged = Version
+        VersionAppend
     }
 
     /// <summary>
@@ -52,15 +49,6 @@ namespace Telmevio.Docuware
         /// <summary>
         /// Append radio button was checked.
         /// </summary>
-        Append,
-
-        // The names the Explorer extension and the WatchDog use.
-        dwcdrJustAppend = Append,
-        dwcdrNewVersion = NewVersion,
-        dwcdrDocumentChanged = Overwrite,
-        Discard = None,
-        UpdateDocument = Overwrite,
-        StoreVersion = NewVersion,
-        StoreMultifile = NewDocument
+        Append
     }
 }

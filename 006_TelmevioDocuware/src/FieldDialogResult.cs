@@ -33,11 +33,6 @@ namespace Telmevio.Docuware
         /// <summary>
         /// Abort was pressed and only the current item is skipped.
         /// </summary>
-        AbortCurrent,
-
-        // The names the store callers use.
-        OkIndividual = Commit,
-        OkAll = CommitAll,
-        Skip = AbortCurrent
+        AbortCurrent
     }
 }

@@ -95,9 +95,9 @@ namespace ArchivExplorer.Tests
         }
 
         [Theory]
-        [InlineData("btnCommitAll", DialogResult.None, FieldDialogResult.OkAll)]
+        [InlineData("btnCommitAll", DialogResult.None, FieldDialogResult.CommitAll)]
         [InlineData("btnCancel", DialogResult.Yes, FieldDialogResult.Abort)]
-        [InlineData("btnCancel", DialogResult.No, FieldDialogResult.Skip)]
+        [InlineData("btnCancel", DialogResult.No, FieldDialogResult.AbortCurrent)]
         public void StoreDialogForSeveralFilesAnswersAsTheStoreLoopExpects(string button, DialogResult abortAll, FieldDialogResult expected)
         {
             var dialog = Dialog(Store, false, Values("COMPANY", "Neu AG"));
@@ -139,7 +139,7 @@ namespace ArchivExplorer.Tests
         [Fact]
         public void DocumentChangedDialogOffersAVersionNotBelowTheCurrent()
         {
-            var dialog = new DocumentChangedDialog(new DocumentVersion(1, 0), new DocumentVersion(2, 0), DocumentChangedDialogMode.DocumentChanged) { FileName = "RE-1001.pdf" };
+            var dialog = new DocumentChangedDialog(new DocumentVersion(1, 0), new DocumentVersion(2, 0), DocumentChangedDialogMode.Version) { FileName = "RE-1001.pdf" };
             string shownCurrent = null;
             UiDriver.Drive(() => dialog.ShowDialog(), form =>
             {
@@ -153,7 +153,7 @@ namespace ArchivExplorer.Tests
                 ((Button)form.AcceptButton).PerformClick();
             });
             Assert.Equal("1.0", shownCurrent);
-            Assert.Equal(DocumentChangedDialogResult.StoreVersion, dialog.Result);
+            Assert.Equal(DocumentChangedDialogResult.NewVersion, dialog.Result);
             Assert.Equal(("1.1", "small fix"), (dialog.NewVersion.ToString(), dialog.NewVersion.Comment));
             // The control made with a version shows it, and hands it back with its comment.
             var control = new DocumentVersionControl(new DocumentVersion(1, 2, "note"));
