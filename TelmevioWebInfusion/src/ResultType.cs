@@ -8,11 +8,6 @@ namespace Telmevio.WebInfusion
         /// <summary>
         /// Has no explicit value, so it is 3.
         /// </summary>
-        Unknown,
-
-        // The names WebInfusion.exe (StoreViewDialog) returns, with the meaning its caller reads.
-        Complete = Completed,
-        Cancelled = Canceled,
-        Aborted = Error
+        Unknown
     }
 }
