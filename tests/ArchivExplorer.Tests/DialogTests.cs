@@ -13,7 +13,7 @@ using Xunit;
 
 namespace ArchivExplorer.Tests
 {
-    /// <summary>The dialogs of 005 and 006, each driven through its own public members under Xvfb.</summary>
+    /// <summary>The dialogs of Telmevio.Controls and Telmevio.Docuware, each driven through its own public members under Xvfb.</summary>
     public class DialogTests : TestServer
     {
         private const string QuickSearch = "a1b2c3d4-1001-4000-8000-000000000011";
