@@ -60,8 +60,8 @@ namespace Telmevio.Docuware
                 // The flag must be set before the spins are written, or the changing handlers
                 // would validate and overwrite the value just assigned.
                 _suppressEvents = true;
-                spinMajor.Value = (decimal)_version.Major;
-                spinMinor.Value = (decimal)_version.Minor;
+                spinMajor.Value = _version.Major;
+                spinMinor.Value = _version.Minor;
                 txtComment.Text = _version.Comment;
                 ApplyVersionToControls(_version);
 
