@@ -955,16 +955,16 @@ namespace Telmevio.ArchiveXplorer.WatchDog
       // is the changed event to be ignored
       if ( _delayChangedEventAfterCreation.ContainsKey( e.FullPath ) )
       {
-        DateTime d;
-        if ( _delayChangedEventAfterCreation.TryGetValue( e.FullPath , out d ) )
+        DateTime delayedUntil;
+        if ( _delayChangedEventAfterCreation.TryGetValue( e.FullPath , out delayedUntil ) )
         {
           // A change inside the delay window is dropped and the entry stays; the first change
           // after the window removes the entry and goes on.
-          if ( DateTime.Now < d )
+          if ( DateTime.Now < delayedUntil )
             return;
         }
 
-        _delayChangedEventAfterCreation.TryRemove( e.FullPath , out d);
+        _delayChangedEventAfterCreation.TryRemove( e.FullPath , out delayedUntil);
       }
 
       if (_ignoreFileChangedEvent.ContainsKey(e.FullPath))
