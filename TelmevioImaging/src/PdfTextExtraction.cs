@@ -190,10 +190,10 @@ namespace Telmevio.Imaging
 			{
 				// Only this engine's settings type is accepted; anything else, including null,
 				// throws.
-				var s = value as PdfTextExtractionSettings;
-				if (s == null)
+				var settings = value as PdfTextExtractionSettings;
+				if (settings == null)
 					throw new ArgumentException("Settings must be of type PdfTextExtractionSettings.");
-				this._settings = s;
+				this._settings = settings;
 			}
 		}
 

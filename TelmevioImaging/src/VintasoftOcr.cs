@@ -234,10 +234,10 @@ namespace Telmevio.Imaging
 			}
 			set
 			{
-				var s = value as VintasoftOcrSettings;
-				if (s == null)
+				var settings = value as VintasoftOcrSettings;
+				if (settings == null)
 					throw new ArgumentException("Settings must be of type VintasoftOcrSettings.");
-				this._settings = s;
+				this._settings = settings;
 			}
 		}
 
